@@ -1,0 +1,60 @@
+Imports System.Data.Linq.Mapping
+Imports Fensavex.Db
+
+''' <summary>
+''' Product group master. Product.ProductGroupId points at Id, and Product.ProductGroupName
+''' shows Name. Code and Name also implement ICommonMaster. Column gives no Name, so renaming a
+''' property changes the column it maps to.
+''' </summary>
+<Table()>
+Public Class ProductGroup
+    Inherits BaseTable(Of ProductGroup)
+    Implements IBaseTable
+    Implements ICommonMaster
+
+#Region "メンバ"
+
+    ''' <summary>ID</summary>
+    <Column()>
+    Public Property Id As Long
+
+    ''' <summary>コード</summary>
+    <Column()>
+    Public Property Code As String Implements ICommonMaster.Code
+
+    ''' <summary>名前</summary>
+    <Column()>
+    Public Property Name As String Implements ICommonMaster.Name
+
+    ''' <summary>作成日時</summary>
+    <Column()>
+    Public Property CreatedAt As DateTime? Implements IBaseTable.CreatedAt
+
+    ''' <summary>更新日時</summary>
+    <Column()>
+    Public Property UpdatedAt As DateTime? Implements IBaseTable.UpdatedAt
+
+    ''' <summary>削除日時</summary>
+    <Column()>
+    Public Property DeletedAt As DateTime? Implements IBaseTable.DeletedAt
+
+    ''' <summary>編集者ID</summary>
+    <Column()>
+    Public Property EditorId As Long Implements IBaseTable.EditorId
+
+    ''' <summary>有効フラグ</summary>
+    <Column()>
+    Public Property Enabled As Boolean
+
+    ''' <summary>同期番号</summary>
+    <Column()>
+    Public Property SyncNumber As Long Implements IBaseTable.SyncNumber
+
+    ''' <summary>同期コード</summary>
+    <Column()>
+    Public Property SyncChar As String Implements IBaseTable.SyncChar
+
+#End Region
+
+
+End Class
