@@ -6,7 +6,7 @@ Imports System.Reflection
 Imports Fensavex.Db
 Imports Fensavex.Db.SQLite
 
-Public Class Controller
+Partial Public Class Controller
 
 #Region "接続"
     ''' <summary>
@@ -172,7 +172,7 @@ Public Class Controller
 
         Dim data As IBaseTable = TryCast(entity, IBaseTable)
         If Not data Is Nothing Then
-            context.ExecuteCommand("update Sequence set Status = 1, SyncChar = null, SyncNumber = 0 where Name = '" & tableName & "' and Key = " & data.Id & ";")
+            context.ExecuteCommand("update Sequence set Status = 1, SyncChar = null, SyncNumber = 0 where Name = '" & tableName & "' and Key = " & entity.Id & ";")
         End If
     End Sub
 
@@ -634,7 +634,7 @@ Public Class Controller
             tax1.Date = New Date(1989, 4, 1)
             tax1.TaxTypeId = 1
             tax1.Rate = 5
-            tax1.RoundMode = VBRoundMode.RoundOff
+            tax1.RoundMode = RoundModes.Round
             tax1.Enabled = True
             Context.InsertOnSubmit(tax1)
 
@@ -643,7 +643,7 @@ Public Class Controller
             tax2.Date = New Date(2014, 4, 1)
             tax2.TaxTypeId = 1
             tax2.Rate = 8
-            tax2.RoundMode = VBRoundMode.RoundOff
+            tax2.RoundMode = RoundModes.Round
             tax2.Enabled = True
             Context.InsertOnSubmit(tax2)
 
@@ -663,7 +663,7 @@ Public Class Controller
             product.Kana = "ｼｮｳﾋﾝﾒｲ" & product.Id
             product.Abbreviation = "商品" & product.Id
             product.ProductGroupId = 1
-            product.PriceType = PriceType.ExcludeTax
+            product.PriceType = PriceTypes.TaxOut
             product.TaxTypeId = 1
             product.Price = 1000
             product.Cost = 800
@@ -683,7 +683,7 @@ Public Class Controller
             sales.CustomerId = 1
             sales.CustomerName = "テスト顧客1"
             sales.OfficialName = "先方担当名"
-            sales.Tax = Tax.GetTaxValue(product.Price, 8, VBRoundMode.RoundOff)
+            sales.Tax = Tax.GetTaxValue(product.Price, 8, RoundModes.Round)
             sales.TaxOut = sales.Tax
             sales.Subtotal = product.Price + sales.Tax
             sales.CostTotal = product.Cost
@@ -705,9 +705,9 @@ Public Class Controller
             salesDetail.ProductName = product.Name
             salesDetail.Price = product.Price
             salesDetail.Cost = product.Cost
-            salesDetail.PriceType = PriceType.ExcludeTax
+            salesDetail.PriceType = PriceTypes.TaxOut
             salesDetail.TaxTypeId = 1
-            salesDetail.Tax = Tax.GetTaxValue(product.Price, 8, VBRoundMode.RoundOff)
+            salesDetail.Tax = Tax.GetTaxValue(product.Price, 8, RoundModes.Round)
             salesDetail.Total = salesDetail.Price + salesDetail.Tax
             salesDetail.CostTotal = salesDetail.Cost
             salesDetail.Enabled = True
@@ -1070,7 +1070,7 @@ Public Class Controller
         'バージョンアップ処理
         Using Context As Context = Connector.CreateContext()
             For Each user As User In BaseTable(Of User).Table
-                user.Permission = UserPermission.WriteAccount
+                user.Permission = User.PERMISSION_ADMINISTRATOR
             Next
         End Using
 

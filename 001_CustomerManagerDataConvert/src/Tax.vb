@@ -38,13 +38,13 @@ Imports Fensavex.Db
     Public Shared Function GetTaxValue(price As Decimal, rate As Decimal, round As Integer) As Decimal
         Dim tax As Decimal = 0
         Select Case CType(round, RoundModes)
-            Case RoundModes.RoundDown
+            Case RoundModes.Truncate
                 ' 切り捨て
                 tax = Math.Truncate((price * rate) / 100)
-            Case RoundModes.RoundUp
+            Case RoundModes.Ceiling
                 ' 切り上げ
                 tax = Math.Ceiling((price * rate) / 100)
-            Case RoundModes.RoundNumber
+            Case RoundModes.Round
                 ' 四捨五入
                 tax = Math.Round((price * rate) / 100, MidpointRounding.AwayFromZero)
             Case Else
@@ -65,13 +65,13 @@ Imports Fensavex.Db
         ' DivideByZeroException.
         Dim hosu = (100 + rate) / rate
         Select Case CType(round, RoundModes)
-            Case RoundModes.RoundDown
+            Case RoundModes.Truncate
                 ' 切り捨て
                 tax = CInt(Fix(price / hosu))
-            Case RoundModes.RoundUp
+            Case RoundModes.Ceiling
                 ' 切り上げ
                 tax = Math.Ceiling(price / hosu)
-            Case RoundModes.RoundNumber
+            Case RoundModes.Round
                 ' 四捨五入
                 tax = Math.Round(price / hosu, MidpointRounding.AwayFromZero)
             Case Else

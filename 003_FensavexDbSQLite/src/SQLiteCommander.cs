@@ -306,7 +306,7 @@ namespace Fensavex.Db.SQLite
 
         private string CreateSortOrders(OrderBy order)
         {
-            return order.Name + ((order.Direction == OrderByDirection.Desc) ? " desc" : " asc");
+            return order.Name + ((order.Direction == OrderByDirection.Descending) ? " desc" : " asc");
         }
     }
 }

@@ -6,13 +6,6 @@ Imports Fensavex.Db
 Namespace Old
     Partial Public Module ComUpdate
 
-        ''' <summary>
-        ''' {0} receives the line break and {1} the digits shown after "E".
-        ''' </summary>
-        Private Const ERROR_MSG As String = _
-                                    "データベースの更新に失敗しました。{0}{0}" & _
-                                    "エラーコード：E{1}"
-
 
         '=======================================================================
         ' データベース構造の更新

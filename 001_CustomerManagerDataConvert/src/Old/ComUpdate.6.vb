@@ -17,7 +17,7 @@ Partial Public Module ComUpdate
         ShowCautionMessage()
         Try
             '変換先DBオープン
-            Using ma As New Fensavex.Db.MDBAssist(dest_name, _
+            Using ma As New MDBAssist(dest_name, _
                                              "", _
                                              "Admin", _
                                              DataBasePassword, _
@@ -39,7 +39,7 @@ Partial Public Module ComUpdate
     ''' <summary>
     ''' 更新処理サブ(Ver2.0.2)
     ''' </summary>
-    Private Sub updateFor2_0_2Sub(ByVal ma As Fensavex.Db.MDBAssist)
+    Private Sub updateFor2_0_2Sub(ByVal ma As MDBAssist)
         Dim sql As String
         '見積システムSQL
         sql = "ALTER TABLE T_SALES ALTER COLUMN [CUSTOMER_TANTOU_NAME] TEXT(50);"
@@ -69,7 +69,7 @@ Partial Public Module ComUpdate
         ShowCautionMessage()
         Try
             '変換先DBオープン
-            Using ma As New Fensavex.Db.MDBAssist(dest_name, _
+            Using ma As New MDBAssist(dest_name, _
                                              "", _
                                              "Admin", _
                                              DataBasePassword, _
@@ -91,7 +91,7 @@ Partial Public Module ComUpdate
     ''' <summary>
     ''' 更新処理サブ(Ver2.1.0)
     ''' </summary>
-    Private Sub updateFor2_1_0Sub(ByVal ma As Fensavex.Db.MDBAssist)
+    Private Sub updateFor2_1_0Sub(ByVal ma As MDBAssist)
         Dim sql As String = ""
         '変更SQL文を格納するリスト
         Dim chgList As New List(Of String)
@@ -326,7 +326,7 @@ Partial Public Module ComUpdate
         ShowCautionMessage()
         Try
             '変換先DBオープン
-            Using ma As New Fensavex.Db.MDBAssist(dest_name, _
+            Using ma As New MDBAssist(dest_name, _
                                              "", _
                                              "Admin", _
                                              DataBasePassword, _
@@ -349,7 +349,7 @@ Partial Public Module ComUpdate
     ''' 更新処理サブ(Ver2.1.1)
     ''' </summary>
     ''' <param name="ma">MDBAssistオブジェクト</param>
-    Private Sub updateFor2_1_1Sub(ByVal ma As Fensavex.Db.MDBAssist)
+    Private Sub updateFor2_1_1Sub(ByVal ma As MDBAssist)
         Dim sql As String = ""
         Dim row As New Dictionary(Of String, Object)
         Dim rows As New List(Of Dictionary(Of String, Object))
@@ -547,7 +547,7 @@ Partial Public Module ComUpdate
         ' The caution message is shown before the file is opened, as in the other version steps.
         ShowCautionMessage()
         Try
-            Using ma As New Fensavex.Db.MDBAssist(dest_name, _
+            Using ma As New MDBAssist(dest_name, _
                                              "", _
                                              "Admin", _
                                              DataBasePassword, _
