@@ -467,7 +467,7 @@ Partial Public Class Controller
                     columnType = "datetime"
                 End If
 
-                AddColumnIfNotExists(command, type.Name, prop.Name, columnType)
+                AddColumnIfNotExists(command, type.Name, If(attr.Name, prop.Name), columnType)
 
             End If
         Next
@@ -900,7 +900,7 @@ Partial Public Class Controller
     ''' </summary>
     Public Shared Function CheckDataBase(ByVal path As String) As Boolean
 
-        Dim result As Boolean = SQLiteConnector.CheckDataBase(path.Replace("\", "\\"), SystemConst.DataBasePassword)
+        Dim result As Long = SQLiteConnector.CheckDataBase(path.Replace("\", "\\"), SystemConst.DataBasePassword)
 
         If result < 0 Then
             Dim message As String = "顧客マネージャーのデータベースではないため" & vbCrLf _

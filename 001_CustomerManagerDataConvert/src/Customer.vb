@@ -13,7 +13,7 @@ Public Class Customer
     ''' <summary>
     ''' 主キー
     ''' </summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
 
     ''' <summary>
     ''' コード(ハンディ連携可能)

@@ -25,7 +25,7 @@ Public Class CustomerUser
     ''' Auto-properties such as Id and Enabled are set by LINQ to SQL through the property itself,
     ''' since no Storage is given.
     ''' </summary>
-    <Column()>
+    <Column(IsPrimaryKey:=True)>
     Public Property Id() As Long
 
     <Column()>

@@ -11,7 +11,7 @@ Module Extensions
     <Runtime.CompilerServices.Extension()>
     Public Function ToEnumName(Of T As Structure)(ByVal obj As T) As String
 
-        Return ""
+        Return obj.ToString()
 
     End Function
 

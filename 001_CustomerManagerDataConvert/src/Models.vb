@@ -39,7 +39,7 @@ Public Class SupportDetailUser
     Public Sub New()
         MyBase.New()
     End Sub
-    Public Property Id() As Long
+    <Global.System.Data.Linq.Mapping.ColumnAttribute(IsPrimaryKey:=True)> Public Property Id() As Long
 
     ''' <summary>
     ''' Column() gives no Name, so the column name is the property name. LINQ to SQL fills this
@@ -218,7 +218,7 @@ Public Class ScheduleUser
     Public Sub New()
         MyBase.New()
     End Sub
-    Public Property Id() As Long
+    <Global.System.Data.Linq.Mapping.ColumnAttribute(IsPrimaryKey:=True)> Public Property Id() As Long
 
 
     <Global.System.Data.Linq.Mapping.ColumnAttribute()> _
@@ -371,7 +371,7 @@ Public Class RoutineUser
     Public Sub New()
         MyBase.New()
     End Sub
-    Public Property Id() As Long
+    <Global.System.Data.Linq.Mapping.ColumnAttribute(IsPrimaryKey:=True)> Public Property Id() As Long
 
     <Global.System.Data.Linq.Mapping.ColumnAttribute()> _
     Public Property RoutineId() As Long
@@ -527,7 +527,7 @@ Public Class UserAffiliation
     Public Sub New()
         MyBase.New()
     End Sub
-    Public Property Id() As Long
+    <Global.System.Data.Linq.Mapping.ColumnAttribute(IsPrimaryKey:=True)> Public Property Id() As Long
 
     <Global.System.Data.Linq.Mapping.ColumnAttribute()> _
     Public Property UserId() As Long

@@ -14,7 +14,7 @@ Public Class Official
 #Region "メンバ"
 
     ''' <summary>ID</summary>
-    <Column()>
+    <Column(IsPrimaryKey:=True)>
     Public Property Id As Long
 
     ''' <summary>コード

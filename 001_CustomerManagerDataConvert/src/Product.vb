@@ -15,7 +15,7 @@ Public Class Product
 #Region "メンバ"
 
     ''' <summary>ID</summary>
-    <Column()>
+    <Column(IsPrimaryKey:=True)>
     Public Property Id As Long
 
     ''' <summary>コード</summary>

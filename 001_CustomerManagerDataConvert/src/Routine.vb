@@ -3,7 +3,7 @@ Imports System.Data.Linq.Mapping
 
 ''' <summary>
 ''' Maps one recurring schedule routine to its table through LINQ to SQL attributes. Only properties
-''' marked Column are read and written; Id and Enabled carry no such attribute here.
+''' marked Column are read and written; Enabled carries no such attribute here.
 ''' </summary>
 <Table()> Public Class Routine
     Inherits BaseTable(Of Routine)
@@ -49,7 +49,7 @@ Imports System.Data.Linq.Mapping
     Private _Associations As EntitySet(Of RoutineUser) = New EntitySet(Of RoutineUser)
 
     ''' <summary>ID</summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     ''' <summary>繰り返し開始日</summary>
     <Column()> Public Property RangeStartDate As Date?
         Get

@@ -48,7 +48,7 @@ Imports System.Data.Linq.Mapping
 #End Region
 
     ''' <summary>ID</summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     ''' <summary>顧客ID</summary>
     <Column()> Public Property CustomerId As Long
         Get

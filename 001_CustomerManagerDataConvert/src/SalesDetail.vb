@@ -13,7 +13,7 @@ Public Class SalesDetail
         Amount = 0
     End Sub
 
-    <Column(IsPrimaryKey:=True, IsDbGenerated:=True, CanBeNull:=False)>
+    <Column(IsPrimaryKey:=True, CanBeNull:=False)>
     Public Property Id As Long
     <Column>
     Public Property SalesId As Long

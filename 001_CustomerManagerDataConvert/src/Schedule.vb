@@ -9,7 +9,7 @@ Public Class Schedule
     Inherits BaseTable(Of Schedule)
     Implements IBaseTable
 
-    <Column(IsPrimaryKey:=True, IsDbGenerated:=True, CanBeNull:=False)>
+    <Column(IsPrimaryKey:=True, CanBeNull:=False)>
     Public Property Id As Long
 
     <Column>

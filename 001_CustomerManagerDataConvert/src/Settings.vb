@@ -18,7 +18,7 @@ Public Class Settings
     ''' </summary>
     Public Shared Property UserVersion As Long = 0
 
-    <Column(IsPrimaryKey:=True, IsDbGenerated:=True, CanBeNull:=False)>
+    <Column(IsPrimaryKey:=True, CanBeNull:=False)>
     Public Property Id As Long
     <Column>
     Public Property OpenPassword As String

@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.Data.Linq.Mapping
+Imports Fensavex.Db
 
 ''' <summary>
 ''' Each row holds a user-defined label for a custom field. The shared properties below tie each
@@ -17,7 +18,7 @@ Imports System.Data.Linq.Mapping
 
 #Region "Database Columns"
 
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column()> Public Property Name As String
     'この3つに関しては CreatedAt, UpdatedAt, DeletedAt は使わない。
     <Column()> Public Property CreatedAt As Date? Implements IBaseTable.CreatedAt
@@ -119,7 +120,7 @@ Imports System.Data.Linq.Mapping
     ''' Runs a query on every call with no caching. It returns Nothing when no row has this Id.
     ''' </summary>
     Private Shared Function GetName(id As Long) As String
-        Dim value = Table.Where(Function(si) si.Id = id).Select(Function(si) si.Name).FirstOrDefault()
+        Dim value = Table.Where(Function(si) si.Id = id).Select(Function(si) si.Name).OnceOrDefault()
         Return value
     End Function
 

@@ -12,7 +12,7 @@ Imports Fensavex.Db
 
 #Region "Database Columns"
 
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column()> Public Property CustomerId As Long
     <Column()> <DisplayName("関係者")> Public Property OfficialName As String
     <Column()> Public Property SupportTypeId As Long

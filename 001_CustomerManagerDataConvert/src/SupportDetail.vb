@@ -12,7 +12,7 @@ Imports Fensavex.Db
 
 #Region "Database Columns"
 
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column()> Public Property SupportId As Long
     <Column(), DisplayName("対応日時")> Public Property [Date] As Date
     <Column(), DisplayName("内容")> Public Property Content As String

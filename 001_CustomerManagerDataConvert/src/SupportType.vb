@@ -10,7 +10,7 @@ Imports System.Data.Linq.Mapping
     Implements IBaseTable
     Implements ICommonMaster
 
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column(), DisplayName("コード")> Public Property Code As String Implements ICommonMaster.Code
     <Column(), DisplayName("名称")> Public Property Name As String Implements ICommonMaster.Name
     <Column()> Public Property CustomerId As Long

@@ -11,7 +11,7 @@ Imports Fensavex.Db
     Implements IBaseTable
 
     'Id,TaxTypeId,Date,Rate,RoundMode,CreatedAt,UpdatedAt,DeletedAt,EditorId,Enabled,SyncNumber,SyncChar
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column()> Public Property TaxTypeId As Long
     <Column()> Public Property [Date] As Date
     <Column()> Public Property Rate As Decimal

@@ -12,7 +12,7 @@ Public Class TaxType
     Public Const DefaultId As Long = 1L
 
     ''' <summary>識別子</summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     ''' <summary>コード</summary>
     <Column>
     Public Property Code As String Implements ICommonMaster.Code

@@ -47,7 +47,7 @@ Public Class User
     End Property
 
     ''' <summary>識別子</summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     ''' <summary>ユーザー番号</summary>
     <Column>
     Public Property Code As String

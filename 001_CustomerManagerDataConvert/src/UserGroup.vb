@@ -10,7 +10,7 @@ Public Class UserGroup
     Implements IBaseTable, ICommonMaster
 
     ''' <summary>識別子</summary>
-    Public Property Id As Long
+    <Column(IsPrimaryKey:=True)> Public Property Id As Long
     <Column>
     Public Property Code As String Implements ICommonMaster.Code
     <Column>

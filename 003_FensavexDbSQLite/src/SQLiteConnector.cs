@@ -60,8 +60,8 @@ namespace Fensavex.Db.SQLite
         /// </summary>
         /// <param name="dataSource">Data source path.</param>
         /// <param name="password">Password.</param>
-        /// <returns>Returns true if the data source is valid as database.</returns>
-        public static bool CheckDataBase(string dataSource, string password)
+        /// <returns>The user_version of the database, or -1 if the data source can't be opened as a database with this password.</returns>
+        public static long CheckDataBase(string dataSource, string password)
         {
             try
             {
@@ -72,17 +72,16 @@ namespace Fensavex.Db.SQLite
                     using (var cmd = conn.CreateCommand())
                     {
                         cmd.CommandText = "PRAGMA user_version;";
-                        var v = (long)cmd.ExecuteScalar();
+                        return (long)cmd.ExecuteScalar();
                     }
                 }
-                return true;
             }
             catch (Exception ex)
             {
                 ex.ToString();
             }
 
-            return false;
+            return -1;
         }
 
         /// <summary>
