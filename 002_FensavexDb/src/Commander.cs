@@ -185,11 +185,11 @@ namespace Fensavex.Db
 
         protected void SetParameters(IEnumerable<Parameter> collection)
         {
-            ReleaseParameters();
             if (collection == null)
             {
                 return;
             }
+            ReleaseParameters();
             foreach (var item in collection)
             {
                 Command.Parameters.Add(CreateDbParameter(item.Value, item.DbType));

@@ -69,7 +69,7 @@ namespace Fensavex.Db.SQLite
             {
                 text += " where ";
             }
-            text = text + where ?? string.Empty;
+            text = text + " " + where ?? string.Empty;
 
             if ((string.IsNullOrWhiteSpace(order) == false) &&
                 (order.ToLower().Trim().StartsWith("order by") == false))
@@ -77,7 +77,7 @@ namespace Fensavex.Db.SQLite
                 text += " order by ";
             }
 
-            text = text + order ?? string.Empty;
+            text = text + " " + order ?? string.Empty;
             if (0 < limit)
             {
                 text += " limit " + limit;
@@ -102,26 +102,12 @@ namespace Fensavex.Db.SQLite
         public override void Select(string tableName, IEnumerable<Fensavex.Db.Parameter> wheres, IEnumerable<OrderBy> orderbys, int limit, int offset)
         {
             // now, build sql
-            var sql = "select * from " + tableName;
-            var conditions = new string[0];
+            var sql = "select * from " + tableName + this.CreateWhereString(wheres);
             var sortOrders = new string[0];
-            if (wheres != null)
-            {
-                conditions = wheres.Select(p => this.CreateConditionString(p))
-                                    .ToArray();
-            }
             if (orderbys != null)
             {
                 sortOrders = orderbys.Select(ob => this.CreateSortOrders(ob))
                                       .ToArray();
-            }
-            if (0 < conditions.Length)
-            {
-                sql += " where 1 = 1";
-                Func<string, bool> check = s => s.ToUpper().Trim().StartsWith("AND ")
-                                                     || s.ToUpper().Trim().StartsWith("OR ");
-                var where2 = conditions.Select(s => (check(s) ? " " : " and ") + s).ToArray();
-                sql += string.Join(string.Empty, where2);
             }
             if (0 < sortOrders.Length)
             {
@@ -140,6 +126,104 @@ namespace Fensavex.Db.SQLite
 
             this.ExecuteReader(sql);
             this.ReleaseParameters();
+        }
+
+        /// <summary>
+        /// Select.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="wheres">Conditions as SQL text.</param>
+        /// <param name="orderbys">Sorting as SQL text.</param>
+        /// <param name="limit">Max record count to retrieve.</param>
+        /// <param name="offset">Offset record count.</param>
+        public override void Select(string table, string wheres, string orderbys, int limit, int offset)
+        {
+            this.ExecuteReader(this.CreateCommandText("*", table, wheres, orderbys, limit, offset));
+        }
+
+        /// <summary>
+        /// Count the records.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="wheres">Conditions.</param>
+        /// <returns>The record count.</returns>
+        public override long Count(string table, IEnumerable<Fensavex.Db.Parameter> wheres)
+        {
+            return Convert.ToInt64(this.ExecuteScalar("select count(*) from " + table + this.CreateWhereString(wheres)));
+        }
+
+        /// <summary>
+        /// Count the records.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="whereString">Conditions as SQL text.</param>
+        /// <returns>The record count.</returns>
+        public override long Count(string table, string whereString)
+        {
+            return Convert.ToInt64(this.ExecuteScalar(this.CreateCommandText("count(*)", table, whereString, null)));
+        }
+
+        /// <summary>
+        /// Insert a record.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="values">Field names and values.</param>
+        /// <returns>The count of inserted records.</returns>
+        public override int Insert(string table, IEnumerable<Fensavex.Db.Parameter> values)
+        {
+            var names = values.Select(p => p.Name).ToArray();
+            var sql = string.Format("insert into {0} ({1}) values ({2})", table, string.Join(", ", names), string.Join(", ", names.Select(n => "?")));
+            return this.ExecuteNonQuery(sql, values);
+        }
+
+        /// <summary>
+        /// Update records.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="values">Field names and values.</param>
+        /// <param name="wheres">Conditions.</param>
+        /// <returns>The count of updated records.</returns>
+        public override int Update(string table, IEnumerable<Fensavex.Db.Parameter> values, IEnumerable<Fensavex.Db.Parameter> wheres)
+        {
+            this.SetParameters(values);
+            var sql = string.Format("update {0} set {1}", table, string.Join(", ", values.Select(p => p.Name + " = ?")));
+            return this.ExecuteNonQuery(sql + this.CreateWhereString(wheres));
+        }
+
+        /// <summary>
+        /// Delete records.
+        /// </summary>
+        /// <param name="table">Target table name.</param>
+        /// <param name="wheres">Conditions.</param>
+        /// <returns>The count of deleted records.</returns>
+        public override int Delete(string table, IEnumerable<Fensavex.Db.Parameter> wheres)
+        {
+            return this.ExecuteNonQuery("delete from " + table + this.CreateWhereString(wheres));
+        }
+
+        /// <summary>
+        /// Create the where clause of the conditions, their values set as database parameters.
+        /// </summary>
+        /// <param name="wheres">Conditions.</param>
+        /// <returns>The where clause, or an empty string.</returns>
+        private string CreateWhereString(IEnumerable<Fensavex.Db.Parameter> wheres)
+        {
+            var sql = string.Empty;
+            var conditions = new string[0];
+            if (wheres != null)
+            {
+                conditions = wheres.Select(p => this.CreateConditionString(p))
+                                    .ToArray();
+            }
+            if (0 < conditions.Length)
+            {
+                sql += " where 1 = 1";
+                Func<string, bool> check = s => s.ToUpper().Trim().StartsWith("AND ")
+                                                     || s.ToUpper().Trim().StartsWith("OR ");
+                var where2 = conditions.Select(s => (check(s) ? " " : " and ") + s).ToArray();
+                sql += string.Join(string.Empty, where2);
+            }
+            return sql;
         }
 
         /// <summary>

@@ -96,6 +96,16 @@ namespace Fensavex.Db.SQLite
         }
 
         /// <summary>
+        /// Creates a command object.
+        /// </summary>
+        /// <param name="setNewTransaction">True If you want to set new transaction, False otherwise.</param>
+        /// <returns>An object of command class.</returns>
+        public override Commander CreateCommander(bool setNewTransaction)
+        {
+            return new SQLiteCommander(this, setNewTransaction);
+        }
+
+        /// <summary>
         /// Compact database. This operation may take time depends on data size.
         /// </summary>
         public override void CompactDataBase()
