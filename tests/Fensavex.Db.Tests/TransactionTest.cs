@@ -13,19 +13,6 @@ namespace Fensavex.Db.Tests
             }
         }
 
-        // Runs the writes on a new connector, disposes it, and counts the rows on the same single connection.
-        private static long CountAfter(System.Action<Connector> write)
-        {
-            using (var connector = new SQLiteConnector())
-            {
-                write(connector);
-            }
-            using (var connector = new SQLiteConnector())
-            {
-                return connector.CreateCommander().Count("T");
-            }
-        }
-
         private static void Insert(Commander commander)
         {
             commander.Insert("T", new[] { new Parameter("Id", 1) });
@@ -34,16 +21,16 @@ namespace Fensavex.Db.Tests
         [Fact]
         public void CommitsAndRollsBack()
         {
-            Assert.Equal(1L, CountAfter(c => { var t = c.BeginTransaction(); Insert(c.CreateCommander(t)); t.Commit(); }));
-            Assert.Equal(1L, CountAfter(c => { var t = c.BeginTransaction(); c.CreateCommander(t).Delete("T", null); t.Rollback(); }));
+            Assert.Equal(1L, CountAfter("T", c => { var t = c.BeginTransaction(); Insert(c.CreateCommander(t)); t.Commit(); }));
+            Assert.Equal(1L, CountAfter("T", c => { var t = c.BeginTransaction(); c.CreateCommander(t).Delete("T", null); t.Rollback(); }));
         }
 
         [Fact]
         public void DisposeCommitsAutoCommitCommandersAndDropsOpenTransactions()
         {
-            Assert.Equal(0L, CountAfter(c => { var t = c.BeginTransaction(); Insert(c.CreateCommander(t)); }));
-            Assert.Equal(0L, CountAfter(c => { var m = c.CreateCommander(true); m.AutoCommit = false; Insert(m); }));
-            Assert.Equal(1L, CountAfter(c => Insert(c.CreateCommander(true))));
+            Assert.Equal(0L, CountAfter("T", c => { var t = c.BeginTransaction(); Insert(c.CreateCommander(t)); }));
+            Assert.Equal(0L, CountAfter("T", c => { var m = c.CreateCommander(true); m.AutoCommit = false; Insert(m); }));
+            Assert.Equal(1L, CountAfter("T", c => Insert(c.CreateCommander(true))));
         }
     }
 }
