@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using Fensavex.Db.SQLite;
 using Xunit;
@@ -54,6 +55,18 @@ namespace Fensavex.Db.Tests
             Assert.Equal(-1, commander[2, -1]);
             Assert.False(commander.Read());
             connector.CompactDataBase();
+        }
+
+        [Fact]
+        public void CheckDataBaseGivesTheUserVersionOrMinusOne()
+        {
+            commander.ExecuteNonQuery("PRAGMA user_version = 3;");
+            Assert.Equal(3L, SQLiteConnector.CheckDataBase(Connector.DataSource, "secret"));
+            Assert.Equal(-1L, SQLiteConnector.CheckDataBase(Connector.DataSource, "wrong"));
+            var text = Path.GetTempFileName();
+            File.WriteAllText(text, "not a database");
+            Assert.Equal(-1L, SQLiteConnector.CheckDataBase(text, "secret"));
+            File.Delete(text);
         }
 
         public static IEnumerable<object[]> Conditions => new[]
