@@ -11,6 +11,7 @@
 ' - A failing statement raises OleDbException with one OleDbError whose NativeError is SQLite's
 '   result code (never one that MDBAssist retries).
 Imports System.Data.SQLite
+Imports System.Text.RegularExpressions
 
 Namespace Global.System.Data.OleDb
 
@@ -20,7 +21,7 @@ Namespace Global.System.Data.OleDb
         Friend ReadOnly Inner As SQLiteConnection
 
         Public Sub New(ByVal connectionString As String)
-            Dim path As String = Text.RegularExpressions.Regex.Match(connectionString, "Data Source\s*=\s*(""(?<p>[^""]*)""|(?<p>[^;]*))", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups("p").Value.Trim
+            Dim path As String = Regex.Match(connectionString, "Data Source\s*=\s*(""(?<p>[^""]*)""|(?<p>[^;]*))", RegexOptions.IgnoreCase).Groups("p").Value.Trim
             If IO.Path.DirectorySeparatorChar <> "\"c Then path = path.Replace("\"c, "/"c)
             Inner = New SQLiteConnection(New SQLiteConnectionStringBuilder With {.DataSource = path, .Pooling = False, .FailIfMissing = True}.ToString)
         End Sub
@@ -163,8 +164,18 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
+        ''' <summary>A name "alias.COLUMN" (Jet's name for a column that two joined tables share) is
+        ''' COLUMN of the table that the alias stands for in the statement.</summary>
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get
+                Dim q As Match = Regex.Match(name, "^(\w+)\.(\w+)$")
+                If q.Success Then
+                    Dim table As String = Regex.Match(command.CommandText, "(\w+)\s+(AS\s+)?" & q.Groups(1).Value & "\b", RegexOptions.IgnoreCase).Groups(1).Value
+                    For i As Integer = 0 To FieldCount - 1
+                        If String.Equals(inner.GetName(i), q.Groups(2).Value, StringComparison.OrdinalIgnoreCase) AndAlso
+                           {table, q.Groups(1).Value}.Contains(inner.GetTableName(i), StringComparer.OrdinalIgnoreCase) Then Return Item(i)
+                    Next
+                End If
                 Return Item(inner.GetOrdinal(name))
             End Get
         End Property
