@@ -67,7 +67,7 @@ Public Class OldDataBaseTest
     End Sub
 
     <Fact>
-    Public Sub SalesConfigLoadsTheTaxRateInForceOnTheDayAndTheRounding()
+    Public Sub SalesConfigLoadsTheTaxRateInForceOnTheDayAndRoundsByIt()
         OldDataBaseFile.Create("CREATE TABLE M_COMPANY (COMPANY_ID INT PRIMARY KEY, PRICE_DIGIT INT, PRICE_ROUND INT, TAX_TYPE INT)",
                                "INSERT INTO M_COMPANY VALUES (1, 2, 2, 1)",
                                "CREATE TABLE M_TAX (TAX_ID INT PRIMARY KEY, TAX_DATE DATETIME, TAX_VALUE MONEY, TAX_ROUND INT)",
@@ -77,9 +77,11 @@ Public Class OldDataBaseTest
         Assert.Equal({5D, SalesConfig.RoundType.Round, 2, SalesConfig.RoundType.Ceiling, SalesConfig.SystemTaxTypes.Included},
                      {SalesConfig.Tax, SalesConfig.TaxRound, SalesConfig.PriceDigit, SalesConfig.PriceRound, SalesConfig.SystemTaxType})
         Assert.Equal("\\#,0.00", SalesConfig.PriceFormat)
+        Assert.Equal({1.24D, 101D}, {SalesConfig.AdjustPrice(1.231D, SalesConfig.PriceDigit), SalesConfig.AdjustTax(100.5D)})
         SalesConfig.Load(#4/1/2014 11:00:00 PM#)
         Assert.Equal(8D, SalesConfig.Tax)
         Assert.Equal(SalesConfig.RoundType.Ceiling, SalesConfig.TaxRound)
+        Assert.Equal(-13D, SalesConfig.AdjustTax(-12.3D))
     End Sub
 
     <Fact>
