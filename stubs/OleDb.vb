@@ -163,9 +163,11 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
+        ''' <summary>Jet names a column that two tables of a join share "alias.NAME" (ComUpdate's
+        ''' 1.9.0 step reads "MCO.CUSTOMER_ID"); SQLite names it NAME: the first such column.</summary>
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get
-                Return Item(inner.GetOrdinal(name))
+                Return Item(inner.GetOrdinal(name.Substring(name.LastIndexOf("."c) + 1)))
             End Get
         End Property
 
