@@ -65,8 +65,14 @@ Public Class ComUpdateTest
     <Fact>
     Public Sub UpdateDataBaseBringsThe2xTemplateTo2705()
         Dim path As String = InFolder(Old.MySetting.OldDataBase)
+        Using ma As New MDBAssist(MDBAssist.OpenMode.ShareExclusive)
+            ma.ExecuteNonQuery("INSERT INTO T_EVENT (EVENT_ID, REPEAT_MODE) VALUES (1, 12)")
+            ma.ExecuteNonQuery("INSERT INTO T_EVENT (EVENT_ID, REPEAT_MODE) VALUES (2, 24)")
+        End Using
         Assert.Null(Old.ComUpdate.UpdateDataBase(path))
         Assert.Equal("2.7.0.5", Scalar(path, "SELECT DATABASE_VERSION FROM M_INFO"))
+        Assert.Equal({512, 302}, {CInt(Scalar(path, "SELECT REPEAT_MODE * 100 + REPEAT_INTERVAL FROM T_EVENT WHERE EVENT_ID = 1")),
+                                  CInt(Scalar(path, "SELECT REPEAT_MODE * 100 + REPEAT_INTERVAL FROM T_EVENT WHERE EVENT_ID = 2"))})
         Assert.Equal(0, CInt(Scalar(path, "SELECT COUNT(OFFICIAL_ZIPCODE) FROM M_CUSTOMER_OFFICIAL")))
         Assert.Equal(0, CInt(Scalar(path, "SELECT COUNT(MINYUKIN_MEMO) FROM T_SEIKYU")))
         Assert.Equal(8, CInt(Scalar(path, "SELECT TAX_VALUE FROM M_TAX WHERE TAX_DATE = #2014/04/01#")))

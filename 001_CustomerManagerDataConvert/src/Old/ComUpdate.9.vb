@@ -26,7 +26,7 @@ Partial Public Module ComUpdate
                 Dim event_id As Integer = ma("EVENT_ID", -1)
                 Dim repeat_mode As Integer = ma("REPEAT_MODE", 0)
 
-                sb = "UPDATE T_EVENT SET REPEAT_MODE = {0}, REPEAT_INTERVAL = {1} WHERE EVENT_ID= " & event_id
+                sb = "UPDATE T_EVENT SET REPEAT_MODE = {0:D}, REPEAT_INTERVAL = {1} WHERE EVENT_ID= " & event_id
                 ' Branch order matters: 12 is tested before the multiple-of-12 case, so 12 becomes
                 ' yearly while 24 becomes monthly with interval 2. Negative values keep their own
                 ' value as the interval.
