@@ -221,8 +221,14 @@ namespace Fensavex.Db
             SetParameters(parameters);
             ReleaseReader();
             SetCommandText(commandText);
-            Reader = Command.ExecuteReader();
-            ReleaseParameters();
+            try
+            {
+                Reader = Command.ExecuteReader();
+            }
+            finally
+            {
+                ReleaseParameters();
+            }
         }
 
         public int ExecuteNonQuery(string commandText)
@@ -235,9 +241,14 @@ namespace Fensavex.Db
             SetParameters(parameters);
             ReleaseReader();
             SetCommandText(commandText);
-            int i = Command.ExecuteNonQuery();
-            ReleaseParameters();
-            return i;
+            try
+            {
+                return Command.ExecuteNonQuery();
+            }
+            finally
+            {
+                ReleaseParameters();
+            }
         }
 
         public object ExecuteScalar(string commandText)
@@ -260,8 +271,15 @@ namespace Fensavex.Db
             SetParameters(parameters);
             ReleaseReader();
             SetCommandText(commandText);
-            object obj = Command.ExecuteScalar();
-            ReleaseParameters();
+            object obj;
+            try
+            {
+                obj = Command.ExecuteScalar();
+            }
+            finally
+            {
+                ReleaseParameters();
+            }
             if (IsNull(obj))
             {
                 obj = @default;
@@ -390,7 +408,7 @@ namespace Fensavex.Db
                 {
                     if (Command.Transaction != null && AutoCommit)
                     {
-                        Command.Transaction.Commit();
+                        Transaction.Commit();
                     }
                     Command.Transaction = null;
                 }

@@ -157,6 +157,7 @@ namespace Fensavex.Db
                 DataContext.Transaction.Rollback();
             }
             DataContext.Transaction = null;
+            AutoCommit = false;
         }
 
         public void SubmitChanges()

@@ -85,7 +85,7 @@ namespace Fensavex.Db.SQLite
 
             if (0 < offset)
             {
-                text += " offset " + offset;
+                text += (0 < limit ? string.Empty : " limit -1") + " offset " + offset;
             }
 
             return text;
@@ -121,7 +121,7 @@ namespace Fensavex.Db.SQLite
 
             if (0 < offset)
             {
-                sql += " offset " + offset;
+                sql += (0 < limit ? string.Empty : " limit -1") + " offset " + offset;
             }
 
             this.ExecuteReader(sql);

@@ -112,6 +112,23 @@ namespace Fensavex.Db.Tests
         }
 
         [Fact]
+        public void SkipsOffsetWithoutLimit()
+        {
+            Assert.Equal("4", Ids(null, null, 0, 3));
+            commander.Select("T", null, "Id", 0, 2);
+            Assert.Equal("3,4", ReadIds());
+        }
+
+        [Fact]
+        public void BindsOnlyItsOwnValuesAfterAFailedStatement()
+        {
+            Assert.ThrowsAny<Exception>(() => commander.Select("T", new[] { new Parameter("Nmae LIKE", "a%") }));
+            Assert.Equal("2,3", Ids(new[] { new Parameter("Name LIKE", "b%") }));
+            Assert.ThrowsAny<Exception>(() => commander.Insert("T", new[] { new Parameter("Id", 1), new Parameter("Name", "x") }));
+            Assert.Equal(1, commander.Delete("T", new[] { new Parameter("Name =", "c") }));
+        }
+
+        [Fact]
         public void SelectsAndCountsByText()
         {
             commander.Select("T", "where Name like 'b%'", "order by Id desc", -1, -1);

@@ -64,6 +64,12 @@ namespace Fensavex.Db.Tests
         }
 
         [Fact]
+        public void DisposeAfterRollbackWritesNothing()
+        {
+            Assert.Equal(0L, CountAfter("Item", c => { var x = c.CreateContext(true); x.InsertOnSubmit(new Item { Id = 1 }); x.Rollback(); x.Dispose(); }));
+        }
+
+        [Fact]
         public void CallsHooksBeforeWrites()
         {
             var deleted = new List<object>();

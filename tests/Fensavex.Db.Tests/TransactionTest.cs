@@ -32,5 +32,13 @@ namespace Fensavex.Db.Tests
             Assert.Equal(0L, CountAfter("T", c => { var m = c.CreateCommander(true); m.AutoCommit = false; Insert(m); }));
             Assert.Equal(1L, CountAfter("T", c => Insert(c.CreateCommander(true))));
         }
+
+        [Fact]
+        public void DisposeAfterTheTransactionEndedByHand()
+        {
+            Assert.Equal(0L, CountAfter("T", c => { var m = c.CreateCommander(true); Insert(m); m.Transaction.Rollback(); m.Dispose(); }));
+            Assert.Equal(2L, CountAfter("T", c => { var m = c.CreateCommander(true); Insert(m); m.Transaction.Commit(); c.CreateCommander(true).Insert("T", new[] { new Parameter("Id", 2) }); }));
+            Assert.Equal(2L, CountAfter("T", c => { var t = c.BeginTransaction(); var m = c.CreateCommander(t); m.Delete("T", null); m.Dispose(); t.Rollback(); }));
+        }
     }
 }
