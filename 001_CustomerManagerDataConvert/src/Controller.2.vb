@@ -250,10 +250,10 @@ Partial Public Class Controller
     ''' </summary>
     ''' <param name="setNewTransaction">コミット後に新しいトランザクションを設定する場合はTrue</param>
     Public Shared Sub Commit(ByVal setNewTransaction As Boolean)
+        Commit()
         If setNewTransaction = True Then
             BeginTransaction()
         End If
-        Commit()
     End Sub
 
 
@@ -466,6 +466,7 @@ Partial Public Class Controller
                 ElseIf dateType.Equals(prop.PropertyType) OrElse ndateType.Equals(prop.PropertyType) Then
                     columnType = "datetime"
                 End If
+                If {intType, longType, decimalType, booleanType}.Contains(prop.PropertyType) Then columnType &= " default 0" '既存の行も読み込めるように
 
                 AddColumnIfNotExists(command, type.Name, If(attr.Name, prop.Name), columnType)
 

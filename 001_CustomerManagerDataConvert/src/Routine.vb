@@ -372,10 +372,11 @@ Imports System.Data.Linq.Mapping
     Public ReadOnly Property IrregularMonths As IEnumerable(Of Date)
         Get
             Dim result = New List(Of Date)
-            ' Each line holds only a month and day. Year 2000 is prefixed for the check because it
-            ' is a leap year, so a 29 February entry still passes.
+            ' Each line holds only a month and day. Year 2000 is prefixed for the first check because
+            ' it is a leap year; the second check, in the current year, lets 29 February through only
+            ' in a year that has that day.
             For Each month_string In IrregularSettings.Split(vbLf)
-                If IsDate("2000/" & month_string) Then
+                If IsDate("2000/" & month_string) AndAlso IsDate(month_string) Then
                     ' The conversion uses the string without that year, so the resulting Date
                     ' carries the current year.
                     result.Add(month_string)

@@ -60,20 +60,18 @@ Imports Fensavex.Db
     ''' </summary>
     Public Shared Function GetTaxInValue(price As Decimal, rate As Decimal, round As Integer) As Decimal
         Dim tax As Decimal = 0
-        ' hosu is the ratio of the tax-inclusive price to the tax it contains: at rate 8 it is 108
-        ' / 8 = 13.5. Rate must not be 0, since Decimal division by zero throws
-        ' DivideByZeroException.
-        Dim hosu = (100 + rate) / rate
+        ' taxIn is the tax contained in the tax-inclusive price: at rate 8, 1,000 * 8 / 108 = 74.07.
+        Dim taxIn = price * rate / (100 + rate)
         Select Case CType(round, RoundModes)
             Case RoundModes.Truncate
                 ' 切り捨て
-                tax = CInt(Fix(price / hosu))
+                tax = CInt(Fix(taxIn))
             Case RoundModes.Ceiling
                 ' 切り上げ
-                tax = Math.Ceiling(price / hosu)
+                tax = Math.Ceiling(taxIn)
             Case RoundModes.Round
                 ' 四捨五入
-                tax = Math.Round(price / hosu, MidpointRounding.AwayFromZero)
+                tax = Math.Round(taxIn, MidpointRounding.AwayFromZero)
             Case Else
                 tax = 0
         End Select

@@ -45,4 +45,12 @@ Public Class ReadTest
         Assert.Equal({"商品名1", "1080", "0"}, {detailCopy.ProductName, detailCopy.Total.ToString(), detailCopy.SalesId.ToString()})
     End Sub
 
+    <Fact>
+    Public Sub IrregularMonthsGives29FebruaryOnlyInALeapYear()
+        Dim year As Integer = Today.Year
+        Dim expected As New List(Of Date) From {New Date(year, 1, 15), New Date(year, 12, 31)}
+        If Date.IsLeapYear(year) Then expected.Insert(1, New Date(year, 2, 29))
+        Assert.Equal(expected, New Routine With {.IrregularSettings = "01/15" & vbLf & "02/29" & vbLf & "12/31"}.IrregularMonths)
+    End Sub
+
 End Class

@@ -42,6 +42,18 @@ Public Class SavingRulesTest
     End Sub
 
     <Fact>
+    Public Sub CommitWithANewTransactionKeepsWhatItCommits()
+        Controller.BeginTransaction()
+        Controller.Context.InsertOnSubmit(New Customer With {.Id = Customer.GetNewId(Controller.Context), .Code = "C1"})
+        Controller.Commit(True)
+        Controller.Context.InsertOnSubmit(New Customer With {.Id = Customer.GetNewId(Controller.Context), .Code = "C2"})
+        Controller.Commit()
+
+        Assert.True(Controller.Initialize(Controller.OpenedDataBase))
+        Assert.Equal(2, Customer.Table.Where(Function(c) c.Code = "C1" OrElse c.Code = "C2").Count())
+    End Sub
+
+    <Fact>
     Public Sub GetNewIdHandsOutTheNextIdAndRecordsIt()
         Assert.Equal({1L, 2L, 3L}, Enumerable.Range(1, 3).Select(Function(i) Sequence.GetNewId(Of User)(Controller.Context)).ToArray())
         Assert.Equal(6L, NewDataBase.Count("select sum(Key) from Sequence where Name = 'User' and Status = 0;"))

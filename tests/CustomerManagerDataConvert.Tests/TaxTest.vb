@@ -19,6 +19,11 @@ Public Class TaxTest
     End Sub
 
     <Fact>
+    Public Sub GetTaxInValueGivesAWholeContainedTaxAsItIsInEveryMode()
+        Assert.Equal({6D, 6D, 6D}, {RoundModes.Truncate, RoundModes.Ceiling, RoundModes.Round}.Select(Function(mode) Tax.GetTaxInValue(206D, 3D, mode)))
+    End Sub
+
+    <Fact>
     Public Sub GetTaxValueRoundsAHalfAwayFromZero()
         Assert.Equal(3D, Tax.GetTaxValue(25D, 10D, RoundModes.Round))
     End Sub

@@ -36,4 +36,16 @@ Public Class VersionUpTest
         Assert.Equal(SupportDetail.Table.Once().Date, Support.Table.Once().LastDate.Value)
     End Sub
 
+    <Fact>
+    Public Sub CustomersOfAFileFromBeforeCapitalAreLoadedAndGetCapital0()
+        Using command As Commander = Controller.Connector.CreateCommander()
+            command.ExecuteNonQuery("alter table Customer drop column Capital; PRAGMA user_version = 1;")
+        End Using
+
+        Assert.True(Controller.Initialize(db.FilePath, True))
+
+        Assert.Equal(17, Controller.GetDataBaseVersion())
+        Assert.All(Customer.Table.ToList(), Sub(c) Assert.True(c.UpdatedAt.HasValue AndAlso c.Capital = 0))
+    End Sub
+
 End Class
