@@ -5,6 +5,8 @@
 -- dataCopy1To2 writes and the 2.x steps (updateFor2_0_2 ...) expect, with the types of the
 -- statements in Old/ (MEMO as TEXT, as the stand-in's JetSql turns it), and the M_INFO, M_SYSTEM
 -- and M_COMPANY rows that dataCopy1To2 updates.
+-- M_COMPANY also holds PRICE_DIGIT and PRICE_ROUND, which SalesConfig.Load reads and no step
+-- adds; the row leaves them empty, so the code's defaults apply (TAX_TYPE is added by 2.1.0).
 -- Columns added by a 2.x step (M_CUSTOMER.ENABLED, T_EVENT.REPEAT_INTERVAL ...) and the tables it
 -- creates are left out, as the step adds them only where its probe fails.
 
@@ -17,8 +19,8 @@ CREATE TABLE M_SYSTEM (SYSTEM_ID INT PRIMARY KEY, CONTACT_HEADER TEXT, LIST_ITEM
 INSERT INTO M_SYSTEM VALUES (1, '', '', '', '', '');
 
 CREATE TABLE M_COMPANY (COMPANY_ID INT PRIMARY KEY, TAX INT, TAX_DIGIT INT, TAX_ROUND INT,
-  LST_UPD_DATE DATETIME);
-INSERT INTO M_COMPANY VALUES (1, 5, 0, 1, NULL);
+  LST_UPD_DATE DATETIME, PRICE_DIGIT INT, PRICE_ROUND INT);
+INSERT INTO M_COMPANY VALUES (1, 5, 0, 1, NULL, NULL, NULL);
 
 CREATE TABLE M_CUSTOMER (CUSTOMER_ID INT PRIMARY KEY, CUSTOMER_TYPE INT, CUSTOMER_CODE TEXT(15),
   CUSTOMER_NAME TEXT(200), CUSTOMER_KANA TEXT(200), CUSTOMER_RYAKU TEXT(30),

@@ -121,6 +121,13 @@ Namespace Global.System.Data.OleDb
             End Using
         End Function
 
+        ''' <summary>A copy with the same connection, text, transaction and parameter values.</summary>
+        Public Function Clone() As OleDbCommand
+            Dim copy As New OleDbCommand(connection) With {.CommandText = CommandText, .Transaction = Transaction}
+            copy.Parameters.AddRange(Parameters.Select(Function(p) New OleDbParameter(p.ParameterName, p.Value)))
+            Return copy
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class

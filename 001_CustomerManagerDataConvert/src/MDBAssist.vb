@@ -615,6 +615,8 @@ Public Class MDBAssist
 
         CreateDataAdapter(sql)
 
+        ' DataAdapterのコマンドは値を持ったまま残し、以後の呼び出しには写しを使う
+        command = command.Clone()
         command.Parameters.Clear()
 
     End Sub

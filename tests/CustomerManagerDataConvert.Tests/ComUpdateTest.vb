@@ -94,4 +94,14 @@ Public Class ComUpdateTest
         Assert.Equal(2, Directory.GetFiles(IO.Path.GetDirectoryName(path)).Length)
     End Sub
 
+    <Fact>
+    Public Sub SalesConfigLoadsFromTheUpgradedTemplateAndAnUpgraded1xFile()
+        For Each source As String In {Old.MySetting.OldDataBase, OldDataBaseFile.Create(Version1x)}
+            Assert.Null(Old.ComUpdate.UpdateDataBase(InFolder(source)))
+            SalesConfig.Load(#1/1/2015#)
+            Assert.Equal({8D, SalesConfig.RoundType.Floor, 0, SalesConfig.RoundType.Floor, SalesConfig.SystemTaxTypes.Included},
+                         {SalesConfig.Tax, SalesConfig.TaxRound, SalesConfig.PriceDigit, SalesConfig.PriceRound, SalesConfig.SystemTaxType})
+        Next
+    End Sub
+
 End Class

@@ -34,6 +34,21 @@ Public Class MDBAssistTest
     End Sub
 
     <Fact>
+    Public Sub DataAdapterFillsWithItsParametersAndTheNextCallBindsItsOwn()
+        OldDataBaseFile.Create("CREATE TABLE M_TEST (ID INT PRIMARY KEY, NAME TEXT(50))",
+                               "INSERT INTO M_TEST VALUES (1, 'a')", "INSERT INTO M_TEST VALUES (2, 'b')", "INSERT INTO M_TEST VALUES (3, 'c')")
+        Using ma As New MDBAssist(MDBAssist.OpenMode.ShareDenyWrite)
+            ma.CreateDataAdapter("SELECT * FROM M_TEST WHERE ID > ?", New Dictionary(Of String, Object) From {{"@ID", 1}})
+            Dim table As New System.Data.DataTable
+            Assert.Equal(2, ma.DataAdapter.Fill(table))
+            Assert.Equal({"b", "c"}, table.Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r("NAME")))
+            ma.ExecuteReader("SELECT NAME FROM M_TEST WHERE ID = ?", New Dictionary(Of String, Object) From {{"@ID", 3}})
+            Assert.True(ma.Read())
+            Assert.Equal("c", ma("NAME"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FailuresComeOutAsOleDbExceptionOrMDBAssistException()
         OldDataBaseFile.Create("CREATE TABLE T (ID INT)")
         Using ma As New MDBAssist(MDBAssist.OpenMode.ShareDenyWrite)
