@@ -102,29 +102,15 @@ namespace Fensavex.Db.SQLite
         public override void Select(string tableName, IEnumerable<Fensavex.Db.Parameter> wheres, IEnumerable<OrderBy> orderbys, int limit, int offset)
         {
             // now, build sql
-            var sql = "select * from " + tableName + this.CreateWhereString(wheres);
+            var where = this.CreateWhereString(wheres);
             var sortOrders = new string[0];
             if (orderbys != null)
             {
                 sortOrders = orderbys.Select(ob => this.CreateSortOrders(ob))
                                       .ToArray();
             }
-            if (0 < sortOrders.Length)
-            {
-                sql += " order by " + string.Join(", ", sortOrders);
-            }
 
-            if (0 < limit)
-            {
-                sql += " limit " + limit;
-            }
-
-            if (0 < offset)
-            {
-                sql += (0 < limit ? string.Empty : " limit -1") + " offset " + offset;
-            }
-
-            this.ExecuteReader(sql);
+            this.ExecuteReader(this.CreateCommandText("*", tableName, where, string.Join(", ", sortOrders), limit, offset));
             this.ReleaseParameters();
         }
 
