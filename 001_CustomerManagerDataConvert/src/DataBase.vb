@@ -672,10 +672,10 @@ Partial Public Class DataBase
                 ' long for the suffix to line up.
                 s = s.Substring(8, s.Length - 8)
 
-                ' For example, a highest suffix of 0012 gives 0013. Serials stop at 0999. If the
-                ' highest suffix is 999 or more, or is not numeric, the result stays at serial
+                ' For example, a highest suffix of 0012 gives 0013. Serials stop at 9999. If the
+                ' highest suffix is 9999 or more, or is not numeric, the result stays at serial
                 ' 0001.
-                If IsNumeric(s) AndAlso CDbl(s) < 999 Then
+                If IsNumeric(s) AndAlso CDbl(s) < 9999 Then
                     s = (CDec(s) + 1D).ToString("0000")
                     result = target_date & s
                 End If

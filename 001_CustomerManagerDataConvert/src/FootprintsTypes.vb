@@ -94,5 +94,5 @@ Public Enum FootprintsTypes As Long
     SalesAnalysisCustomer = 11030
     SalesAnalysisUser = 11040
 
-    SummarySearch = 11000
+    SummarySearch = 12000
 End Enum

@@ -17,14 +17,14 @@ Public Class Gender
 
     ''' <summary>表示文字列から性別コードを取得</summary>
     Public Shared Function GetGenderCode(ByVal str As String) As String
-        ' Only the exact label その他 maps to 3. The longer label that GetGenderStr returns for
-        ' code 3 falls through to "0", as does any unknown text.
+        ' その他 and the longer label that GetGenderStr returns for code 3 both map to 3; any
+        ' unknown text gives "0".
         Select Case str
             Case "男性"
                 Return "1"
             Case "女性"
                 Return "2"
-            Case "その他"
+            Case "その他", "その他（企業など）"
                 Return "3"
         End Select
         Return "0"

@@ -114,8 +114,8 @@ Public Class MDBAssist
         Set(ByVal value As String)
             ' The getter returns the composed text, so reading Message back does not give the
             ' assigned value. Assigning "x" stores errorPlace, then "x", a CRLF and the current
-            ' CommandText.
-            errorMessage = errorPlace & value & vbCrLf & command.CommandText
+            ' CommandText (none when the connection failed before the command was made).
+            errorMessage = errorPlace & value & vbCrLf & command?.CommandText
         End Set
     End Property
     ''' <summary>クエリーの取得、設定</summary>
@@ -509,7 +509,7 @@ Public Class MDBAssist
     Private Sub SetParameter(ByVal param As Dictionary(Of String, Object))
 
         ' This adds parameters and never clears them, so every caller clears Parameters
-        ' afterwards. The OLE DB provider binds parameters by position, not by name, so the order
+        ' afterwards; a statement that fails clears them itself. The OLE DB provider binds parameters by position, not by name, so the order
         ' in which the dictionary yields its keys must match the order of the markers in the SQL.
         For Each key As String In param.Keys
             command.Parameters.Add(New OleDbParameter(key, param(key)))
@@ -529,6 +529,7 @@ Public Class MDBAssist
             reader = command.ExecuteReader()
 
         Catch ex As Exception
+            command.Parameters.Clear()
             ErrorFunction(ex)
 
         End Try
@@ -631,15 +632,16 @@ Public Class MDBAssist
 
             CloseDataReader()
 
-            ' A transaction is begun only on the first transactionable call. isTran is reset only
-            ' in Initialize, so later calls reuse the same transaction through command.Transaction
-            ' instead of opening another. While command.Transaction is set, calls with
-            ' transactionable False also run inside it.
+            ' A transaction is begun on the first transactionable call after the instance opened or
+            ' after the last Commit or RollBack; until one of those, later calls reuse it through
+            ' command.Transaction. While command.Transaction is set, calls with transactionable
+            ' False also run inside it.
             If transactionable AndAlso Not isTran Then
                 ' トランザクション開始
                 transaction = connection.BeginTransaction()
                 command.Transaction = transaction
                 isTran = True
+                isCommitOrRollback = False
             End If
 
             command.ExecuteNonQuery()
@@ -647,6 +649,7 @@ Public Class MDBAssist
 
         Catch ex As Exception
 
+            command.Parameters.Clear()
             '
             ' ロールバック
             RollBack()
@@ -811,9 +814,9 @@ Public Class MDBAssist
     Public Sub RollBack()
 
         Try
-            ' After one commit or rollback, this instance never completes another, because
-            ' isCommitOrRollback is reset only in Initialize. An InvalidOperationException from
-            ' Rollback is ignored and leaves the flag unset.
+            ' A transaction already committed or rolled back is not completed again; the next
+            ' transactionable call begins a new one. An InvalidOperationException from Rollback is
+            ' ignored and leaves the flag unset.
             If isCommitOrRollback OrElse transaction Is Nothing Then
                 Exit Sub
             End If
@@ -821,6 +824,7 @@ Public Class MDBAssist
             'ロールバック実行
             transaction.Rollback()
             isCommitOrRollback = True
+            isTran = False
 
             ' The empty Using block only disposes the transaction; the field keeps its reference.
             Using transaction
@@ -852,6 +856,7 @@ Public Class MDBAssist
             ' コミット実行
             transaction.Commit()
             isCommitOrRollback = True
+            isTran = False
 
             Using transaction
             End Using
@@ -859,7 +864,8 @@ Public Class MDBAssist
 
         Catch ex As InvalidOperationException
 
-            ' 何もしない
+            ' コミットできなかったことを呼び出し元に伝える
+            ErrorFunction(ex)
 
         Catch ex As Exception
 

@@ -1,9 +1,9 @@
 Imports System.Data.Linq.Mapping
 
 ''' <summary>
-''' Table name defaults to the class name; only the name column maps.
+''' The database's own catalog, sqlite_master; only the name column maps.
 ''' </summary>
-<Table()> _
+<Table(Name:="sqlite_master")> _
 Public Class SQLiteMaster
 
     <Column(Name:="name")> _

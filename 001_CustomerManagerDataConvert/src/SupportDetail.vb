@@ -68,7 +68,7 @@ Imports Fensavex.Db
 
     Public ReadOnly Property UserIdList As IEnumerable(Of Long)
         Get
-            Dim ids = Me.Users.Select(Function(u) u.Id)
+            Dim ids = Me.Users.Where(Function(u) u IsNot Nothing).Select(Function(u) u.Id)
             Return ids
         End Get
     End Property
@@ -106,9 +106,10 @@ Imports Fensavex.Db
     Public Property EditableUserNames As String
         Get
             ' A blank or whitespace-only override falls back to the names from Users, so setting
-            ' "" or spaces clears it.
+            ' "" or spaces clears it. Users that are not found are skipped, as in UserNames.
             If String.IsNullOrWhiteSpace(Me._EditableUserNames) Then
                 Dim names = From u In Users
+                            Where u IsNot Nothing
                             Select u.Name
                 Return String.Join(", ", names.ToArray())
             Else

@@ -40,6 +40,7 @@ Public Class ComUpdateTest
         "INSERT INTO M_TANTOU (TANTOU_CODE, TANTOU_NAME, TANTOU_KANA) VALUES ('1', '佐藤', 'ｻﾄｳ')",
         "CREATE TABLE T_CONTACT (CONTACT_ID INT PRIMARY KEY, CUSTOMER_ID INT, TITLE TEXT(255), SDATE TEXT(14), DETAIL MEMO, FILE_PATH TEXT(255), LIMIT_DATE TEXT(8), STATUS INT, TANTOU_ID INT, TANTOU_NAME TEXT(50), LST_ADD_DATE DATETIME, LST_UPD_DATE DATETIME)",
         "INSERT INTO T_CONTACT VALUES (1, 1, '見積の相談', '20120620', '見積書を送付', '', '20120630', 1, 1, '佐藤', #2012/06/20#, #2012/06/20#)",
+        "INSERT INTO T_CONTACT VALUES (2, 2, '電話', 'H24.6.20', '折り返し', '', '', 1, 1, '佐藤', #2012/06/20#, #2012/06/20#)",
         "CREATE TABLE T_SCHEDULE (SCHEDULE_ID AUTOINCREMENT PRIMARY KEY, START_DATE TEXT(12), CUSTOMER_ID INTEGER, CUSTOMER_NAME TEXT(200), PLACE TEXT(255), DETAIL MEMO, STATUS INTEGER, LST_ADD_DATE DATETIME, LST_UPD_DATE DATETIME)",
         "INSERT INTO T_SCHEDULE (START_DATE, CUSTOMER_ID, CUSTOMER_NAME, PLACE, DETAIL, STATUS) VALUES ('201207011000', 2, '鈴木商店', '本店', '納品" & vbLf & "午前中', 0)",
         "CREATE TABLE T_OPEN_COUNTER (WINDOW_TYPE INT PRIMARY KEY, OPEN_COUNT INT, LST_ADD_DATE DATETIME, LST_UPD_DATE DATETIME)",
@@ -68,6 +69,8 @@ Public Class ComUpdateTest
         Using ma As New MDBAssist(MDBAssist.OpenMode.ShareExclusive)
             ma.ExecuteNonQuery("INSERT INTO T_EVENT (EVENT_ID, REPEAT_MODE) VALUES (1, 12)")
             ma.ExecuteNonQuery("INSERT INTO T_EVENT (EVENT_ID, REPEAT_MODE) VALUES (2, 24)")
+            ma.ExecuteNonQuery("CREATE INDEX SCHEDULE_CUSTOMER_ID ON T_SCHEDULE (CUSTOMER_ID ASC)")
+            ma.ExecuteNonQuery("CREATE INDEX SCHEDULE_STATUS ON T_SCHEDULE (STATUS ASC)")
         End Using
         Assert.Null(Old.ComUpdate.UpdateDataBase(path))
         Assert.Equal("2.7.0.5", Scalar(path, "SELECT DATABASE_VERSION FROM M_INFO"))
@@ -76,6 +79,7 @@ Public Class ComUpdateTest
         Assert.Equal(0, CInt(Scalar(path, "SELECT COUNT(OFFICIAL_ZIPCODE) FROM M_CUSTOMER_OFFICIAL")))
         Assert.Equal(0, CInt(Scalar(path, "SELECT COUNT(MINYUKIN_MEMO) FROM T_SEIKYU")))
         Assert.Equal(8, CInt(Scalar(path, "SELECT TAX_VALUE FROM M_TAX WHERE TAX_DATE = #2014/04/01#")))
+        Assert.Equal(3, CInt(Scalar(path, "SELECT COUNT(*) FROM sqlite_master WHERE name IN ('SCHEDULE_SDATE', 'SCHEDULE_CUSTOMER_ID', 'SCHEDULE_STATUS')")))
     End Sub
 
     <Fact>
@@ -87,6 +91,7 @@ Public Class ComUpdateTest
         Assert.Equal("千代田区1-1", Scalar(path, "SELECT ADDRESS1 FROM M_CUSTOMER_DETAIL WHERE CUSTOMER_ID = 1"))
         Assert.Equal("<1>", Scalar(path, "SELECT TANTOU_ID FROM T_CONTACT_HEAD WHERE CONTACT_ID = 1 AND TITLE = '見積の相談'"))
         Assert.Equal("見積書を送付", Scalar(path, "SELECT DETAIL FROM T_CONTACT_BODY WHERE CONTACT_ID = 1 AND WRITER_ID = 1"))
+        Assert.Equal("折り返し", Scalar(path, "SELECT DETAIL FROM T_CONTACT_BODY WHERE CONTACT_ID = 2"))
         Assert.Equal("納品", Scalar(path, "SELECT TITLE FROM T_SCHEDULE WHERE CUSTOMER_ID = 2"))
         Assert.Equal("佐藤", Scalar(path, "SELECT TANTOU_NAME FROM M_TANTOU WHERE TANTOU_ID = 1 AND ENABLED = 1"))
         Dim backup As String = IO.Path.Combine(IO.Path.GetDirectoryName(path), "old_Customer.mdb")

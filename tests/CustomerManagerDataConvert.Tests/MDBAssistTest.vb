@@ -14,6 +14,9 @@ Public Class MDBAssistTest
         Using ma As New MDBAssist(MDBAssist.OpenMode.ShareExclusive)
             ma.ExecuteNonQuery("DELETE FROM T WHERE ID = @wh_ID", New Dictionary(Of String, Object) From {{"@x", 1}}, True)
             ma.RollBack()
+            ' The next transactional write begins a transaction of its own, which RollBack undoes too.
+            ma.ExecuteNonQuery("DELETE FROM T", True)
+            ma.RollBack()
         End Using
         Using ma As New MDBAssist(String.Format(MDBAssist.CONNECTION_FORMAT, path, DataBase.User, "", "Read"))
             ma.ExecuteReader("SELECT * FROM T ORDER BY ID")
@@ -42,6 +45,7 @@ Public Class MDBAssistTest
             Dim table As New System.Data.DataTable
             Assert.Equal(2, ma.DataAdapter.Fill(table))
             Assert.Equal({"b", "c"}, table.Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r("NAME")))
+            Assert.ThrowsAny(Of DbException)(Sub() ma.ExecuteReader("SELECT [X] FROM M_TEST WHERE ID = ?", New Dictionary(Of String, Object) From {{"@ID", 1}}))
             ma.ExecuteReader("SELECT NAME FROM M_TEST WHERE ID = ?", New Dictionary(Of String, Object) From {{"@ID", 3}})
             Assert.True(ma.Read())
             Assert.Equal("c", ma("NAME"))

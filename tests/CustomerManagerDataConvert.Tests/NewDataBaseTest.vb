@@ -15,6 +15,7 @@ Public Class NewDataBaseTest
         Assert.Equal(30L, NewDataBase.Count("select count(*) from sqlite_master where type = 'table';"))
         Assert.Equal(1L, NewDataBase.Count("select count(*) from pragma_table_info('Settings') where name = 'Enable';"))
         Assert.Equal(1L, NewDataBase.Count("select count(*) from sqlite_master where type = 'index' and name = 'Sequence_NameKey';"))
+        Assert.Contains("Settings", Controller.Context.GetTable(Of SQLiteMaster)().Select(Function(t) t.Name).ToList())
         Assert.Equal(17, Controller.GetDataBaseVersion())
     End Sub
 

@@ -46,6 +46,17 @@ Public Class ReadTest
     End Sub
 
     <Fact>
+    Public Sub SupportDetailSkipsAStaffMemberThatIsNotFound()
+        Dim detail As SupportDetail = SupportDetail.Table.Once()
+        Controller.Context.InsertOnSubmit(New SupportDetailUser With {.Id = SupportDetailUser.GetNewId(Controller.Context), .SupportDetailId = detail.Id, .UserId = 999})
+        Controller.Commit()
+        Controller.Refresh()
+        detail = SupportDetail.Table.Once()
+        Assert.Empty(detail.UserIdList)
+        Assert.Equal("", detail.EditableUserNames)
+    End Sub
+
+    <Fact>
     Public Sub IrregularMonthsGives29FebruaryOnlyInALeapYear()
         Dim year As Integer = Today.Year
         Dim expected As New List(Of Date) From {New Date(year, 1, 15), New Date(year, 12, 31)}

@@ -62,12 +62,12 @@ Public Class SavingRulesTest
     <Fact>
     Public Sub FootprintsSaveAddsToTheStoredCountOneRowPerType()
         Footprints.CountUp(FootprintsTypes.MenuButtonSupport)
-        Footprints.CountUp({FootprintsTypes.MenuButtonCustomer, FootprintsTypes.MenuButtonSupport})
+        Footprints.CountUp({FootprintsTypes.MenuButtonCustomer, FootprintsTypes.MenuButtonSupport, FootprintsTypes.SalesAnalysisOpen, FootprintsTypes.SummarySearch})
         Footprints.Save()
         Footprints.CountUp(FootprintsTypes.MenuButtonCustomer)
         Footprints.Save()
-        Assert.Equal("100=2,110=2", Footprints.SetFootprints())
-        Assert.Equal(2, Footprints.Table.Count())
+        Assert.Equal("100=2,110=2,11000=1,12000=1", Footprints.SetFootprints())
+        Assert.Equal(4, Footprints.Table.Count())
     End Sub
 
 End Class

@@ -150,9 +150,12 @@ Partial Public Module ComUpdate
 
         Catch
 
+            Throw
+
         End Try
 
-        ' If anything in the Try throws, sql_list stays empty and only the version is stamped.
+        ' If anything in the Try throws, the error goes up to updateFor2_7_0_5 and the version is
+        ' not stamped.
         For Each sql In sql_list
             ma.ExecuteNonQuery(sql, True, False)
         Next

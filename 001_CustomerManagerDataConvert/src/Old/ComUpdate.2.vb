@@ -267,7 +267,7 @@ Partial Public Module ComUpdate
             " UPDATE" + vbLf + _
             "   T_CONTACT" + vbLf + _
             " SET" + vbLf + _
-            "   FILE_PATH = " + ToVarchar(String.Format("<FILELIST><FILEINFO><NAME>{0}</NAME><PATH>{0}</PATH></FILEINFO></FILELIST>", f_list)) + vbLf + _
+            "   FILE_PATH = " + ToVarchar(String.Format("<FILELIST><FILEINFO><NAME>{0}</NAME><PATH>{0}</PATH></FILEINFO></FILELIST>", System.Security.SecurityElement.Escape(f_list))) + vbLf + _
             " WHERE" + vbLf + _
             "   CONTACT_ID = " + cont_id.ToString() + vbLf + _
             " "
@@ -437,9 +437,9 @@ Partial Public Module ComUpdate
         While (ma.Read)
             sdate = CStr(ma("SDATE", ""))
 
-            ' Length is the only test, so any 8-character SDATE is reshaped. Rows of any other
-            ' length keep SDATE2 as NULL.
-            If (8 = sdate.Length) Then
+            ' Only an 8-character SDATE that reads as a yyyy/MM/dd date is reshaped. Rows of any
+            ' other form keep SDATE2 as NULL.
+            If (8 = sdate.Length) AndAlso IsDate(sdate.Insert(6, "/").Insert(4, "/")) Then
                 ' Inserting at index 6 before index 4 keeps index 4 valid. For example, "20110620"
                 ' becomes "201106/20", then "2011/06/20", then "2011/06/20 00:00:00".
                 sdate = sdate.Insert(6, "/").Insert(4, "/") + " 00:00:00"

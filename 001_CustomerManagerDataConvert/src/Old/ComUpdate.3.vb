@@ -88,7 +88,7 @@ Partial Public Module ComUpdate
         ' 削除レコード一掃用ｆ-1
         Try
             strSql = "SELECT CUSTOMER_ID FROM M_CUSTOMER WHERE [TEL]='090-0000-0000'"
-            ma.ExecuteReader()
+            ma.ExecuteReader(strSql)
 
             strSql = vbLf & " DELETE FROM M_CUSTOMER" & vbLf & _
                      " WHERE TEL='090-0000-0000';"
@@ -153,7 +153,7 @@ Partial Public Module ComUpdate
                 Continue While
             Else
                 If detail.Contains(vbLf) Then
-                    detail = detail.Split(vbLf)(0)
+                    detail = detail.Split(vbLf)(0).TrimEnd(ControlChars.Cr)
                 End If
                 If 20 < detail.Length Then
                     detail = detail.Substring(0, 20)
@@ -602,6 +602,7 @@ Partial Public Module ComUpdate
         Catch ex As Exception
             Dim msg As String = String.Format(ERROR_MSG, vbCrLf, "1090000")
             MsgBox(msg, MsgBoxStyle.Information, TITLE)
+            DeleteTemp(dest_name)
 
             Throw
         End Try

@@ -97,7 +97,7 @@ Partial Public Module ComUpdate
             val("URL") = ""
             val("GROUP_ID") = ma1("GROUP_ID", -1I)
             val("LST_ADD_DATE") = ma1("LST_ADD_DATE", lstAddDate)
-            val("LST_UPD_DATE") = ma1("LST_ADD_DATE", lstAddDate)
+            val("LST_UPD_DATE") = ma1("LST_UPD_DATE", lstAddDate)
             ' Every customer gets placeholder rows in M_CUSTOMER_DETAIL, M_CUSTOMER_SPECIAL and
             ' M_CUSTOMER_OTHER here. The later sections only update those tables by CUSTOMER_ID,
             ' so this loop must run before them. Otherwise their updates match no row and the data

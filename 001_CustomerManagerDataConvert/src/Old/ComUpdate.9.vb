@@ -356,12 +356,13 @@ Partial Public Module ComUpdate
             sb = "DROP INDEX SCHEDULE_SDATE ON T_SCHEDULE"
             ' A successful DROP shows the index exists. RollBack is then relied on to undo the
             ' drop, so an existing index is kept and only a missing one is created in the Catch.
+            ' That creation is committed at once, so the RollBack of the next probe keeps it.
             ma.ExecuteNonQuery(sb, True, False)
             ma.RollBack()
         Catch ex As Exception
             '削除できない場合正常に作成し直す
             sb = "CREATE INDEX SCHEDULE_SDATE ON T_SCHEDULE (START_DATE ASC);"
-            ma.ExecuteNonQuery(sb, True, False)
+            ma.ExecuteNonQuery(sb, True, True)
         End Try
         Try
             '一旦インデックスを消す
@@ -371,7 +372,7 @@ Partial Public Module ComUpdate
         Catch ex As Exception
             '削除できない場合正常に作成し直す
             sb = "CREATE INDEX SCHEDULE_CUSTOMER_ID ON T_SCHEDULE (CUSTOMER_ID ASC);"
-            ma.ExecuteNonQuery(sb, True, False)
+            ma.ExecuteNonQuery(sb, True, True)
         End Try
         Try
             '一旦インデックスを消す
