@@ -44,8 +44,11 @@ namespace Fensavex.Db
             AutoCommit = true;
         }
 
+        private Connector connector;
+
         public Commander(Connector connector, Transaction transaction)
         {
+            this.connector = connector;
             Command = connector.CreateCommand();
             if (transaction != null)
             {
@@ -289,7 +292,8 @@ namespace Fensavex.Db
 
         public T ExecuteScalar<T>(string commandText, IEnumerable<Parameter> parameters, T @default)
         {
-            return (T)ExecuteScalar(commandText, parameters, (object)@default);
+            object value = ExecuteScalar(commandText, parameters, (object)@default);
+            return value is T ? (T)value : (T)Convert.ChangeType(value, Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T));
         }
 
         public void Select(string table)
@@ -420,6 +424,7 @@ namespace Fensavex.Db
         {
             ReleaseReader();
             ReleaseCommand();
+            connector.ReleaseCommander(this);
         }
     }
 }

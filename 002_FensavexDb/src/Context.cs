@@ -207,19 +207,25 @@ namespace Fensavex.Db
                 {
                     using(DataContext)
                     {
-                        if(AutoCommit)
+                        try
                         {
-                            ChangeSet changeset = GetChangeSet();
-                            if(0 < changeset.Inserts.Count || 0 < changeset.Updates.Count || 0 < changeset.Deletes.Count)
+                            if(AutoCommit)
                             {
-                                SubmitChanges();
-                            }
-                            if(DataContext.Transaction != null)
-                            {
-                                Commit();
+                                ChangeSet changeset = GetChangeSet();
+                                if(0 < changeset.Inserts.Count || 0 < changeset.Updates.Count || 0 < changeset.Deletes.Count)
+                                {
+                                    SubmitChanges();
+                                }
+                                if(DataContext.Transaction != null)
+                                {
+                                    Commit();
+                                }
                             }
                         }
-                        Release();
+                        finally
+                        {
+                            Release();
+                        }
                     }
                     DataContext = null;
                 }

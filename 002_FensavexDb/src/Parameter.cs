@@ -116,7 +116,7 @@ namespace Fensavex.Db
             {
                 return false;
             }
-            if (param.Name == Name && param.RowValue == RowValue && param.DbType == DbType)
+            if (param.Name == Name && Equals(param.RowValue, RowValue) && param.DbType == DbType)
             {
                 return true;
             }

@@ -27,7 +27,7 @@ namespace Fensavex.Db
                 {
                     throw new KeyNotFoundException("指定されたキーはディレクトリ内に存在しませんでした。");
                 }
-                return p;
+                return p.Value;
             }
             set
             {

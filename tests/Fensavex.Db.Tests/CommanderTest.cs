@@ -143,6 +143,8 @@ namespace Fensavex.Db.Tests
         {
             var wheres = new ParameterCollection();
             wheres["Id >"] = 1;
+            Assert.Equal(1, wheres["Id >"]);
+            Assert.Contains(new Parameter("Id >", 1), wheres);
             Assert.Equal(3L, commander.Count("T", wheres));
             Assert.Equal(4L, commander.Count("T"));
             Assert.Equal(2, commander.Update("T", new[] { new Parameter("X", 9) }, new[] { new Parameter("Name LIKE", "b%") }));
