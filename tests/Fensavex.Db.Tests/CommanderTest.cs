@@ -135,6 +135,8 @@ namespace Fensavex.Db.Tests
             Assert.Equal("3,2", ReadIds());
             commander.Select("T", "Id > 1", "Id desc", 1, 1);
             Assert.Equal("3", ReadIds());
+            commander.Select("T", "Id > 2", "order by Id desc", -1, -1);
+            Assert.Equal("4,3", ReadIds());
             Assert.Equal(2L, commander.Count("T", "X is null"));
         }
 
