@@ -509,8 +509,9 @@ Public Class MDBAssist
     Private Sub SetParameter(ByVal param As Dictionary(Of String, Object))
 
         ' This adds parameters and never clears them, so every caller clears Parameters
-        ' afterwards; a statement that fails clears them itself. The OLE DB provider binds parameters by position, not by name, so the order
-        ' in which the dictionary yields its keys must match the order of the markers in the SQL.
+        ' afterwards; a statement that fails clears them itself. The OLE DB provider binds
+        ' parameters by position, not by name, so the order in which the dictionary yields its
+        ' keys must match the order of the markers in the SQL.
         For Each key As String In param.Keys
             command.Parameters.Add(New OleDbParameter(key, param(key)))
         Next
