@@ -13,7 +13,7 @@ Partial Public Module ComUpdate
         ' only updated, never inserted, so ma2 must already hold those rows or their settings are
         ' not carried over. The section order matters where a later section updates rows an
         ' earlier one inserted.
-        Dim d As Long = -1
+        Dim customerId As Long = -1
         Dim val As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
         Dim where As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
         ' A single timestamp is taken for the whole run. It is the fallback wherever a source date
@@ -74,12 +74,12 @@ Partial Public Module ComUpdate
                 bd = DBNull.Value
             End If
 
-            ' d carries the current customer id into the insert statements below. It falls back to
-            ' -1 if the column is missing.
-            d = CLng(ma1("CUSTOMER_ID", -1I))
+            ' customerId carries the current customer's id into the insert statements below. It falls
+            ' back to -1 if the column is missing.
+            customerId = CLng(ma1("CUSTOMER_ID", -1I))
 
             ' -> M_CUSTOMER
-            val("CUSTOMER_ID") = d
+            val("CUSTOMER_ID") = customerId
             val("CUSTOMER_TYPE") = ma1("CUSTOMER_TYPE", 0)
             val("CUSTOMER_CODE") = ma1("CUSTOMER_CODE", "")
             val("CUSTOMER_NAME") = ma1("CUSTOMER_NAME", "")
@@ -106,7 +106,7 @@ Partial Public Module ComUpdate
             val.Clear()
 
             ' -> M_CUSTOMER_DETAIL
-            val("CUSTOMER_ID") = d
+            val("CUSTOMER_ID") = customerId
             ' val deliberately still holds only CUSTOMER_ID, so the same dictionary makes the bare
             ' DETAIL and SPECIAL rows. TANTOU_ID is added only for the OTHER row.
             ma2.InsertData("M_CUSTOMER_DETAIL", val, True, False)
@@ -126,7 +126,7 @@ Partial Public Module ComUpdate
         ma1.ExecuteReader(sql)
 
         While ma1.Read
-            d = CLng(ma1("CUSTOMER_ID", 1))
+            customerId = CLng(ma1("CUSTOMER_ID", 1))
 
             val("JOB_ID") = ma1("JOB_ID", -1I)
             val("JOB_NAME") = ma1("JOB_NAME", "")
@@ -149,7 +149,7 @@ Partial Public Module ComUpdate
             val("WORKPLACE_ADDRESS2") = ma1("WORKPLACE_ADDRESS2", "")
             ' The where dictionary is not cleared inside the loop. The CUSTOMER_ID key is simply
             ' overwritten on each row and is reused by the M_CUSTOMER update below.
-            where("CUSTOMER_ID") = d
+            where("CUSTOMER_ID") = customerId
             ma2.UpdateData("M_CUSTOMER_DETAIL", val, where, True, False)
             val.Clear()
 
@@ -169,13 +169,13 @@ Partial Public Module ComUpdate
         ma1.ExecuteReader(sql)
 
         While ma1.Read
-            d = CLng(ma1("CUSTOMER_ID", -1I))
+            customerId = CLng(ma1("CUSTOMER_ID", -1I))
 
             val("MEMO1") = ma1("MEMO1", "")
             val("MEMO2") = ma1("MEMO2", "")
             val("MEMO3") = ma1("MEMO3", "")
             val("STAFF_LINK") = ma1("STAFF_LINK", "")
-            where("CUSTOMER_ID") = d
+            where("CUSTOMER_ID") = customerId
             ' val is not cleared per row, but every row assigns the same keys, so no value leaks
             ' from one customer to the next.
             ma2.UpdateData("M_CUSTOMER_OTHER", val, where, True, False)

@@ -281,7 +281,7 @@ Partial Public Module ComUpdate
                     '項目ループ用に一度ローカル変数に入れる
                     Dim customerId As Long = CLng(ma.Item("MCO.CUSTOMER_ID", -1))
                     'MAIN連絡先
-                    Dim cusotmerTypeId As Integer = CInt(ma.Item("CUSTOMER_TYPE", CustomerTypes.Personal))
+                    Dim customerType As Integer = CInt(ma.Item("CUSTOMER_TYPE", CustomerTypes.Personal))
                     Dim officialName As String = CStr(ma.Item("STAFF" & i & "_NAME", ""))
                     Dim officialKana As String = CStr(ma.Item("STAFF" & i & "_KANA", ""))
                     Dim officialPost As String = CStr(ma.Item("STAFF" & i & "_POST", ""))
@@ -313,7 +313,7 @@ Partial Public Module ComUpdate
                     dic2("OFFICIAL_MAIL") = officialMail
                     ' The company name is filled in only for company customers. When CUSTOMER_TYPE
                     ' is missing it defaults to Personal, so the name stays empty.
-                    dic2("OFFICIAL_COMPANY_NAME") = If(cusotmerTypeId = CustomerTypes.Company, ma.Item("CUSTOMER_NAME", ""), "")
+                    dic2("OFFICIAL_COMPANY_NAME") = If(customerType = CustomerTypes.Company, ma.Item("CUSTOMER_NAME", ""), "")
                     dic2("OFFICIAL_UNIT") = officialUnit
                     dic2("OFFICIAL_POST") = officialPost
                     dic2("OFFICIAL_MEMO") = ""
@@ -663,7 +663,6 @@ Partial Public Module ComUpdate
         ' This is the 2.0 conversion. It copies the data into a timestamped temp file and, on
         ' success, keeps a backup of oldDbName and replaces dest_name with the temp file.
         Dim fiMoto As New IO.FileInfo(oldDbName)
-        Dim oldDbfullpath As String = fiMoto.FullName
         Dim jfilename As String = ""
         Dim jfilename2 As String = ""
 

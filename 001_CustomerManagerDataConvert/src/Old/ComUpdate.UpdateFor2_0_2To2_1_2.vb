@@ -351,7 +351,6 @@ Partial Public Module ComUpdate
     ''' <param name="ma">MDBAssistオブジェクト</param>
     Private Sub updateFor2_1_1Sub(ByVal ma As MDBAssist)
         Dim sql As String = ""
-        Dim row As New Dictionary(Of String, Object)
         Dim rows As New List(Of Dictionary(Of String, Object))
         ' This list first holds the negative staff IDs to renumber.
         Dim chgList As New List(Of String)                          '担当者ID（負数）および変更SQL文を格納するリスト
@@ -363,7 +362,7 @@ Partial Public Module ComUpdate
         chgList.Clear()
         ' Only negative IDs are renumbered, and -999 is left unchanged. IDs come back as strings
         ' and are reused as text inside the SQL and the "<id>" keys.
-        sql = "SELECT * FROM M_TANTOU WHERE TANTOU_ID < 0 AND TANTOU_ID <> " & -999
+        sql = "SELECT * FROM M_TANTOU WHERE TANTOU_ID < 0 AND TANTOU_ID <> " & User.ADMIN_USER_ID
         ma.ExecuteReader(sql)
         While ma.Read
             chgList.Add(ma.Item("TANTOU_ID", -1))

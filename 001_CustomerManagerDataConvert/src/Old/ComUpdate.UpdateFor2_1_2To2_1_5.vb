@@ -675,12 +675,12 @@ Partial Public Module ComUpdate
             ' The descending sort puts the highest CUSTOMER_ID in the first row, and that value
             ' seeds the sequence. With customers 3, 7 and 12 it is 12. The returned object is
             ' converted on assignment to an Integer, so a value that cannot convert throws here.
-            Dim cnt As Integer = ma.ExecuteScalar(sql, mainte_item, 0)
+            Dim maxCustomerId As Integer = ma.ExecuteScalar(sql, mainte_item, 0)
 
             ' The sequence is a single row with SEQUENCE_ID 1. It holds the highest existing ID
-            ' itself, not the next free one. Because cnt is an Integer, only a number is placed in
-            ' the SQL text.
-            sql = "INSERT INTO M_SEQUENCE ([SEQUENCE_ID], [CUSTOMER_ID]) VALUES (1, " & cnt & ");"
+            ' itself, not the next free one. Because maxCustomerId is an Integer, only a number is
+            ' placed in the SQL text.
+            sql = "INSERT INTO M_SEQUENCE ([SEQUENCE_ID], [CUSTOMER_ID]) VALUES (1, " & maxCustomerId & ");"
             ma.ExecuteNonQuery(sql, True, False)
 
         End Try
@@ -741,11 +741,11 @@ Partial Public Module ComUpdate
         ' already exist, so this step depends on 2.1.3 having run first.
         sql = "SELECT CUSTOMER_ID FROM M_CUSTOMER ORDER BY CUSTOMER_ID DESC"
         Dim mainte_item As New Dictionary(Of String, Object)
-        Dim cnt As Integer = ma.ExecuteScalar(sql, mainte_item, 0)
+        Dim maxCustomerId As Integer = ma.ExecuteScalar(sql, mainte_item, 0)
 
         ' There is no WHERE clause, so every row is set. The only row is the one with SEQUENCE_ID
         ' 1, created in 2.1.3.
-        sql = "UPDATE M_SEQUENCE SET [CUSTOMER_ID] = " & cnt & ";"
+        sql = "UPDATE M_SEQUENCE SET [CUSTOMER_ID] = " & maxCustomerId & ";"
         ma.ExecuteNonQuery(sql, True, False)
 
         ' DBバージョン番号の更新

@@ -17,7 +17,6 @@ Namespace Old
         Private Sub updateFor2_7_0Sub(ByVal ma As MDBAssist)
             Dim sql As String = ""
             Dim sqls As New List(Of String)
-            Dim before_index As New Dictionary(Of String, Object)
             Dim customers As New List(Of List(Of String))
 
             '------------------------------------------------------------
@@ -157,9 +156,9 @@ Namespace Old
                     ' OFFICIAL_NO is -1 on every migrated row. The sales contact also gets
                     ' OFFICIAL_TYPE_ID -1, because no type is created for it, and it carries no
                     ' address.
-                    sql &= "," & CStr(-1)
+                    sql &= ",-1"
                     sql &= ",'" & max_official_code & "'"
-                    sql &= ", " & CStr(-1)
+                    sql &= ", -1"
                     ' Single quotes are doubled so that names containing an apostrophe still form
                     ' a valid string literal.
                     sql &= ",'" & Replace(sales_tantou, "'", "''") & "'"
@@ -209,7 +208,7 @@ Namespace Old
                     sql &= " ([CUSTOMER_ID], [OFFICIAL_ID], [OFFICIAL_NO], [OFFICIAL_CODE], [OFFICIAL_TYPE_ID], [OFFICIAL_NAME], [OFFICIAL_TEL], [OFFICIAL_POST], [OFFICIAL_ZIPCODE], [OFFICIAL_PREF], [OFFICIAL_ADDRESS1], [OFFICIAL_ADDRESS2]) "
                     sql &= " VALUES (" & customer_id
                     sql &= "," & CStr(max_official_id + 1)
-                    sql &= "," & CStr(-1)
+                    sql &= ",-1"
                     sql &= ",'" & max_official_code & "'"
                     sql &= ", " & CStr(nouhin_type_id)
                     sql &= ",'" & Replace(nouhin_tantou, "'", "''") & "'"
@@ -257,7 +256,7 @@ Namespace Old
                     sql &= " ([CUSTOMER_ID], [OFFICIAL_ID], [OFFICIAL_NO], [OFFICIAL_CODE], [OFFICIAL_TYPE_ID], [OFFICIAL_NAME], [OFFICIAL_TEL], [OFFICIAL_POST], [OFFICIAL_ZIPCODE], [OFFICIAL_PREF], [OFFICIAL_ADDRESS1], [OFFICIAL_ADDRESS2]) "
                     sql &= " VALUES (" & customer_id
                     sql &= "," & CStr(max_official_id + 1)
-                    sql &= "," & CStr(-1)
+                    sql &= ",-1"
                     sql &= ",'" & max_official_code & "'"
                     sql &= ", " & CStr(seikyu_type_id)
                     sql &= ",'" & Replace(seikyu_tantou, "'", "''") & "'"
@@ -351,7 +350,6 @@ Namespace Old
         Private Sub updateFor2_7_0_1Sub(ByVal ma As MDBAssist)
             Dim sql As String = ""
             Dim sqls As New List(Of String)
-            Dim before_index As New Dictionary(Of String, Object)
 
             '◆テーブル定義更新
             Try
@@ -436,7 +434,6 @@ Namespace Old
         Private Sub updateFor2_7_0_2Sub(ByVal ma As MDBAssist)
             Dim sql As String = ""
             Dim sqls As New List(Of String)
-            Dim before_index As New Dictionary(Of String, Object)
 
             'From M_CUSTOMER_SALES
             'M_CUSTOMER_COVER_RYAKU
@@ -505,7 +502,6 @@ Namespace Old
         Private Sub updateFor2_7_0_3Sub(ByVal ma As MDBAssist)
             Dim sql As String = ""
             Dim sqls As New List(Of String)
-            Dim before_index As New Dictionary(Of String, Object)
 
             'From T_INSATU & T_SEIKYU
             '---------------------------------------------
