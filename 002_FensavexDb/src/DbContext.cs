@@ -39,26 +39,26 @@ namespace Fensavex.Db
 
         public override void SubmitChanges(ConflictMode failureMode)
         {
-            ChangeSet chg = GetChangeSet();
-            foreach(var i in chg.Inserts)
+            ChangeSet changeSet = GetChangeSet();
+            foreach(var entity in changeSet.Inserts)
             {
-                foreach(var v in BeforeInsert)
+                foreach(var handler in BeforeInsert)
                 {
-                    v.Invoke(this, i);
+                    handler.Invoke(this, entity);
                 }
             }
-            foreach(var v in chg.Updates)
+            foreach(var entity in changeSet.Updates)
             {
-                foreach(var x in BeforeUpdate)
+                foreach(var handler in BeforeUpdate)
                 {
-                    x.Invoke(this, v);
+                    handler.Invoke(this, entity);
                 }
             }
-            foreach(var v in chg.Deletes)
+            foreach(var entity in changeSet.Deletes)
             {
-                foreach(var x in BeforeDelete)
+                foreach(var handler in BeforeDelete)
                 {
-                    x.Invoke(this, v);
+                    handler.Invoke(this, entity);
                 }
             }
             base.SubmitChanges(failureMode);

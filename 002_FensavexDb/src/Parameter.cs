@@ -25,7 +25,7 @@ namespace Fensavex.Db
             {
                 return DbType.Int64;
             }
-            if (value is float || value is float? || value is float || value is float?)
+            if (value is float || value is float?)
             {
                 return DbType.Single;
             }
@@ -85,8 +85,7 @@ namespace Fensavex.Db
                 }
                 if (DbType == DbType.DateTime && _Value != null)
                 {
-                    var s = DateTime.Parse(_Value.ToString()).ToString("yyyy-MM-dd HH:mm:ss");
-                    return s;
+                    return DateTime.Parse(_Value.ToString()).ToString("yyyy-MM-dd HH:mm:ss");
                 }
                 return _Value;
             }

@@ -24,9 +24,7 @@ namespace Fensavex.Db.SQLite
         {
             var connectionstring =
                 SQLiteConnector.GetConnectionString(Connector.DataSource, Connector.Password);
-            var connection = new SQLiteConnection(connectionstring);
-
-            return connection;
+            return new SQLiteConnection(connectionstring);
         }
 
         /// <summary>
