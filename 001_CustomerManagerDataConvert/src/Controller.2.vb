@@ -526,11 +526,11 @@ Partial Public Class Controller
             For Each i As Integer In Enumerable.Range(1, 5)
                 customer = New Customer
                 customer.Id = BaseTable(Of Customer).GetNewId(Context)
-                customer.Type = 1
+                customer.Type = CustomerTypes.Personal
                 customer.Code = i.ToString("0000")
                 customer.Name = "テスト顧客" & i
                 customer.Kana = "てすとこきゃく" & i
-                customer.Gender = 2
+                customer.Gender = Genders.Male
                 customer.PhoneNumber1 = "090-1234-5678"
                 customer.PhoneNumberNote1 = "携帯電話"
                 customer.Email = "test@example.com"

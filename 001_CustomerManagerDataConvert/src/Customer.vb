@@ -48,7 +48,7 @@ Public Class Customer
     ''' 個人区分 (1:個人)
     ''' </summary>
     <Column()>
-    Public Property [Type] As Integer = 1
+    Public Property [Type] As Integer = CustomerTypes.Personal
 
     ''' <summary>
     ''' 略称
@@ -444,7 +444,7 @@ Public Class Customer
             ' Only a Type of 1 counts as personal. Every other value, including 0, is shown as a
             ' company. Because Type defaults to 1, new records display as personal.
             Select Case [Type]
-                Case 1
+                Case CustomerTypes.Personal
                     Return CustomerTypes.Personal.ToEnumName()
                 Case Else
                     Return CustomerTypes.Company.ToEnumName()
@@ -461,9 +461,9 @@ Public Class Customer
             ' Gender 2 is male and 3 is female. Any other value, including the default 0 and also
             ' 1, is shown as not set.
             Select Case Gender
-                Case 2
+                Case Genders.Male
                     Return Genders.Male.ToEnumName()
-                Case 3
+                Case Genders.Female
                     Return Genders.Female.ToEnumName()
                 Case Else
                     Return Genders.NotSet.ToEnumName()

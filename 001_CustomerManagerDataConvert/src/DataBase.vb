@@ -326,8 +326,7 @@ Partial Public Class DataBase
             tantou_id = CStr(ma.ExecuteScalar("TANTOU_ID", CustomerOther, "CUSTOMER_ID = " & customer_id.ToString, "", "<-1>"))
             Dim names As String() = GetTantouNames(ma, tantou_id)
             ' Several staff are joined as "A, B".
-            Dim r As String = String.Join(", ", names)
-            Return r
+            Return String.Join(", ", names)
         End Function
 
         ''' <summary>

@@ -972,8 +972,7 @@ Public Class MDBAssist
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Read() As Boolean
-        Dim ret As Boolean = reader.Read
-        Return ret
+        Return reader.Read
     End Function
 
 

@@ -209,7 +209,7 @@ Public Class ScheduleUser
     Private _SyncNumber As Long
 
     ''' <summary>
-    ''' Backs the association exposed through the property named SupportDetail below.
+    ''' Backs the association exposed through the property Schedule below.
     ''' </summary>
     Private _Schedule As System.Data.Linq.EntityRef(Of Schedule)
 
@@ -312,11 +312,10 @@ Public Class ScheduleUser
     End Property
 
     ''' <summary>
-    ''' The property is named SupportDetail but returns the Schedule found through ScheduleId.
-    ''' Callers reach the schedule under this name, so renaming it changes the public surface.
+    ''' The Schedule found through ScheduleId.
     ''' </summary>
     <Global.System.Data.Linq.Mapping.AssociationAttribute(Storage:="_Schedule", ThisKey:="ScheduleId")> _
-    Public Property SupportDetail() As Schedule
+    Public Property Schedule() As Schedule
         Get
             Return Me._Schedule.Entity
         End Get

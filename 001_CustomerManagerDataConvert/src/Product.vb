@@ -49,7 +49,7 @@ Public Class Product
 
     ''' <summary>価格区分ID</summary>
     <Column()>
-    Public Property PriceType As Integer = 1
+    Public Property PriceType As Integer = PriceTypes.TaxIn
 
     ''' <summary>税区分ID</summary>
     <Column()>

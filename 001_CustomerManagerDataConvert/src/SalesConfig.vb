@@ -219,16 +219,14 @@ Public Class SalesConfig
     ''' <remarks></remarks>
     Public Shared Sub Load(ma As MDBAssist, dt As DateTime)
         Dim sql As String
-        Dim sqlTx As String
-        Dim prm As Dictionary(Of String, Object)
-        Dim price As Double
+        Dim sqlCompany As String
+        Dim reverseTax As Double
 
-        sqlTx = "SELECT * FROM M_COMPANY"
+        sqlCompany = "SELECT * FROM M_COMPANY"
         ' 23:59:59 includes rates effective at any time on dt; TOP 1 with DESC picks the latest
         ' one not after that day. The '/' in the format is the current culture's date separator.
         sql = "SELECT TOP 1 TAX_VALUE, TAX_ROUND FROM M_TAX " & _
               "WHERE TAX_DATE <= #{0:yyyy/MM/dd 23:59:59}# ORDER BY TAX_DATE DESC"
-        prm = New Dictionary(Of String, Object)
         sql = String.Format(sql, dt)
 
         ' Tax values are reset so a missing M_TAX row gives these defaults, not values from an
@@ -239,7 +237,7 @@ Public Class SalesConfig
         _taxDigit = 0
         _taxRound = RoundType.Floor
 
-        ma.ExecuteReader(sqlTx)
+        ma.ExecuteReader(sqlCompany)
 
         If ma.Read() Then
             _priceDigit = CInt(ma("PRICE_DIGIT", 0))
@@ -257,8 +255,8 @@ Public Class SalesConfig
         End If
 
         '内税額計算
-        price = CDbl((100 * ((100 + _tax) / CDec(100)) / _tax))
-        _reverseTax = CDec(price)
+        reverseTax = CDbl((100 * ((100 + _tax) / CDec(100)) / _tax))
+        _reverseTax = CDec(reverseTax)
 
         '消費税表示型
         _taxFormat = "#,0"

@@ -120,8 +120,7 @@ Imports Fensavex.Db
     ''' Runs a query on every call with no caching. It returns Nothing when no row has this Id.
     ''' </summary>
     Private Shared Function GetName(id As Long) As String
-        Dim value = Table.Where(Function(si) si.Id = id).Select(Function(si) si.Name).OnceOrDefault()
-        Return value
+        Return Table.Where(Function(si) si.Id = id).Select(Function(si) si.Name).OnceOrDefault()
     End Function
 
     ''' <summary>

@@ -60,16 +60,14 @@ Imports Fensavex.Db
             cont = cont.Replace(vbCrLf, vbLf).Replace(vbCr, String.Empty)
             ' Split always yields at least one element, so the result is never Nothing. For
             ' example, "Call back" & vbCrLf & "Later" gives "Call back".
-            Dim res = cont.Split(vbLf).FirstOrDefault()
-            Return res
+            Return cont.Split(vbLf).FirstOrDefault()
         End Get
     End Property
 
 
     Public ReadOnly Property UserIdList As IEnumerable(Of Long)
         Get
-            Dim ids = Me.Users.Where(Function(u) u IsNot Nothing).Select(Function(u) u.Id)
-            Return ids
+            Return Me.Users.Where(Function(u) u IsNot Nothing).Select(Function(u) u.Id)
         End Get
     End Property
 

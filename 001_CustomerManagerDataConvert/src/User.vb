@@ -74,8 +74,7 @@ Public Class User
             If LoginPassword Is Nothing Then
                 Return ""
             End If
-            Dim w As String = New String("*"c, LoginPassword.Length)
-            Return w
+            Return New String("*"c, LoginPassword.Length)
         End Get
     End Property
     ''' <summary>

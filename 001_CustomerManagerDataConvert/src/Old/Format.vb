@@ -59,8 +59,7 @@ Public Class Format
             year = str.Substring(0, 4)
             month = str.Substring(4, 2)
             day = str.Substring(6, 2)
-            Dim val As String = String.Format("{0}/{1}/{2}", year, month, day)
-            Return val
+            Return String.Format("{0}/{1}/{2}", year, month, day)
         End If
     End Function
 
@@ -98,8 +97,7 @@ Public Class Format
             day = str.Substring(6, 2)
             hour = str.Substring(8, 2)
             min = str.Substring(10, 2)
-            Dim val As String = String.Format("{0}/{1}/{2} {3}:{4}:00", year, month, day, hour, min)
-            Return val
+            Return String.Format("{0}/{1}/{2} {3}:{4}:00", year, month, day, hour, min)
         End If
     End Function
 
