@@ -1,4 +1,4 @@
-''' <summary>N1 create, N2 open and check, N4 first data.</summary>
+''' <summary>The new database: create, open and check, first data.</summary>
 <Collection("Controller")>
 Public Class NewDataBaseTest
     Implements IClassFixture(Of DefaultDataBase)

@@ -1,4 +1,4 @@
-''' <summary>N6: the models' read-only properties on the first data and a few added rows.</summary>
+''' <summary>The models' read-only properties on the first data and a few added rows.</summary>
 <Collection("Controller")>
 Public Class ReadTest
     Implements IClassFixture(Of DefaultDataBase)

@@ -1,4 +1,4 @@
-''' <summary>N5 saving rules, Sequence.GetNewId and N8 footprints.</summary>
+''' <summary>Saving rules, Sequence.GetNewId and footprints.</summary>
 <Collection("Controller")>
 Public Class SavingRulesTest
     Implements IClassFixture(Of NewDataBase)

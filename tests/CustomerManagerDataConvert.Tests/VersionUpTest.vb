@@ -1,4 +1,4 @@
-''' <summary>N3: a database set back to user_version 1 is brought to 17 with each step's change.</summary>
+''' <summary>A database set back to user_version 1 is brought to 17 with each step's change.</summary>
 <Collection("Controller")>
 Public Class VersionUpTest
     Implements IClassFixture(Of DefaultDataBase)
